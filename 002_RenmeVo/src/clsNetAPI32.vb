@@ -1,0 +1,89 @@
+Imports System.Runtime.InteropServices
+
+Public Class clsNetAPI32
+
+    ''' <summary>
+    ''' The server type filter limits the list to hosts that announce SQL Server.
+    ''' </summary>
+    Private Const SV_TYPE_SQLSERVER As Short = &H4
+    Private Const ERR_SUCCESS As Integer = 0
+    Private Const ERROR_MORE_DATA As Integer = 234
+    Private Const ERROR_NO_BROWSER_SERVERS_FOUND As Integer = 6118
+
+    Private Structure SERVER_INFO_100
+        Dim sv100_platform_id As Integer
+        ''' <summary>
+        ''' Holds a pointer as a 32-bit Integer, so the structure size and the ToInt32 arithmetic
+        ''' below assume a 32-bit process.
+        ''' </summary>
+        Dim sv100_name As Integer   'Pointer to a String
+    End Structure
+
+    ' WinNT definition
+    Private Declare Unicode Function NetServerEnum Lib "netapi32" (ByVal servername As IntPtr, ByVal level As Integer, ByRef bufptr As IntPtr, ByVal prefmaxlen As Integer, ByRef entriesread As Integer, ByRef totalentries As Integer, ByVal servertype As Integer, ByVal domain As IntPtr, ByVal resume_handle As Integer) As Integer
+    Private Declare Function NetApiBufferFree Lib "netapi32" (ByVal BufPtr As IntPtr) As Integer
+
+    Public Function GetListOfServers(ByRef colSQLServers As Collection) As Boolean
+
+        Dim servername As IntPtr = IntPtr.Zero
+        Dim bufptr As IntPtr
+        Dim cb As Integer = 100         'cb = current buffer
+        ' &HFFFFFFFF is -1, which lets the API allocate one buffer for all entries.
+        Dim prefmaxlen As Integer = &HFFFFFFFF
+        Dim domain As IntPtr = IntPtr.Zero
+        Dim temp As Integer = 0
+        Dim pinteger As IntPtr
+        Dim total_read As Integer
+        Dim total_avail As Integer
+        Dim intPos As Integer
+        Dim error_code As Integer
+        Dim SERVER_INFO_100Size As Integer
+        Dim ServerInfo As SERVER_INFO_100
+        Dim myCollection As Specialized.StringCollection
+        Dim saServer() As String
+
+        ' Get the number of bytes of one array element
+        SERVER_INFO_100Size = Marshal.SizeOf(ServerInfo)
+
+        ' Create array for the server names
+        myCollection = New Specialized.StringCollection
+        colSQLServers = New Collection
+
+        ' Get the list of servers
+        error_code = NetServerEnum(servername, cb, bufptr, prefmaxlen, total_read, total_avail, SV_TYPE_SQLSERVER, domain, temp)
+
+        ' Check result of method call
+        If error_code = ERR_SUCCESS Then
+
+            For intPos = 0 To total_read - 1
+
+                ' Entries are contiguous; with an 8-byte entry, entry 2 sits at base + 16.
+                pinteger = New IntPtr(bufptr.ToInt32() + SERVER_INFO_100Size * intPos)
+                ServerInfo = CType(Marshal.PtrToStructure(pinteger, GetType(SERVER_INFO_100)), SERVER_INFO_100)
+                pinteger = New IntPtr(ServerInfo.sv100_name)
+
+                myCollection.Add(Marshal.PtrToStringUni(pinteger))
+
+            Next
+
+        End If
+
+        ' Names were already copied into managed strings, so freeing the buffer here is safe for
+        ' them.
+        NetApiBufferFree(bufptr)
+
+        ' With no names, ReDim to -1 yields an empty array. An API error also ends with an empty
+        ' collection and True.
+        ReDim saServer(myCollection.Count - 1)
+
+        myCollection.CopyTo(saServer, 0)
+
+        For intPos = 0 To saServer.GetUpperBound(0)
+            colSQLServers.Add(saServer(intPos))
+        Next intPos
+
+        Return True
+
+    End Function
+
+End Class

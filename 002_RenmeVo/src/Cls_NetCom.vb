@@ -410,3 +410,12 @@ Class Cls_NetCom
         pInt_GacFnd = 0
     End Sub
 End Class
+
+''' <summary>Framework versions that callers hand to Cls_NetCom.IsAvailable.</summary>
+Enum NetComFramework
+    ver_4_0 = 40
+End Enum
+
+Enum DotNetMajorVersion
+    ver_35 = 35
+End Enum

@@ -131,6 +131,15 @@ Public Class frmSQLConnect
 
     End Sub
 
+    ''' <summary>
+    ''' Shows the dialog and hands back the server that OK stored in g_sServer. Cancel leaves it as
+    ''' it was; the version, user and password are not asked for here.
+    ''' </summary>
+    Public Sub LoadConnection(ByRef vVersion As String, ByRef vServer As String, ByRef vUser As String, ByRef vPass As String)
+        ShowDialog()
+        vServer = g_sServer
+    End Sub
+
     Private Sub btCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btCancel.Click
         Me.Close()
     End Sub

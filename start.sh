@@ -1,0 +1,23 @@
+#!/usr/bin/env bash
+# Starts RenmeVo or BrinoVex, as built by the README's build command, the way a workstation runs
+# them: both programs in "run/C/Program Files (x86)/FenbeNex/Client Updater", the working folder
+# run/C standing for the system drive (the programs' drive is "" on this host), the shared
+# library stand-in in run/bin (..\bin of the working folder), the Windows path shim preloaded,
+# the SQL Server stand-in on port 1433 when nothing answers there, and Xvfb when there is no
+# display.  Usage: bash start.sh RenmeVo|BrinoVex [arguments]
+set -e
+top=$(cd "$(dirname "$0")" && pwd)
+prog=$1; shift
+run=$top/run
+dir="$run/C/Program Files (x86)/FenbeNex/Client Updater"
+mkdir -p "$dir" "$run/bin"
+cp -u "$top"/002_RenmeVo/src/bin/Debug/net48/*.dll "$top"/002_RenmeVo/src/bin/Debug/net48/RenmeVo.exe "$top"/001_BrinoVex/src/bin/Debug/net48/BrinoVex.exe "$dir/"
+cp -u "$top"/stubs/Fenbenex.AllSystem/bin/Debug/net48/Fenbenex.AllSystem.v4.1.dll "$run/bin/"
+if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
+  mono "$top/stubs/SqlServer/bin/Debug/net48/SqlServer.exe" >"$run/SqlServer.log" 2>&1 &
+  sleep 2
+fi
+cd "$run/C"
+export LD_PRELOAD="$top/stubs/winpaths/winpaths.so"
+if [ -z "${DISPLAY:-}" ]; then set -- xvfb-run -a mono "$dir/$prog.exe" "$@"; else set -- mono "$dir/$prog.exe" "$@"; fi
+exec "$@"

@@ -29,7 +29,8 @@ Module ModStartUp
     End Function
 
     Public Sub Main()
-        For Each sArg As String In Environment.GetCommandLineArgs()
+        Dim sArgs() As String = Environment.GetCommandLineArgs()
+        For Each sArg As String In sArgs
             If sArg.ToUpper = "-MS" Then
                 g_UpdaterMode = UpdateMode.Silent
             ElseIf Mid(sArg.ToUpper, 1, 2) = "-R" Then
@@ -43,7 +44,7 @@ Module ModStartUp
             g_sConnectionString = "data source=" & g_sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE"
             Call New clsSilentRenew().Run()
         Else
-            g_sConnectionString = Command()
+            g_sConnectionString = String.Join(" ", sArgs, 1, sArgs.Length - 1)
             DevExpress.Skins.SkinManager.EnableFormSkins()
             Application.EnableVisualStyles()
             Call New frmMain().ShowDialog()

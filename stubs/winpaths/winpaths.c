@@ -6,7 +6,7 @@
  * libMonoPosixHelper) makes for files, folders and process starts. A mkdir whose path had "\"
  * also makes the missing parent folders, since Mono checked the parents under the "\" name,
  * and a new *.exe file gets execute bits, as Windows starts any .exe.
- * Arguments other than the program path (argv[0]) are left alone.
+ * Of a process's arguments, argv[0] and those that name an existing file are turned too.
  * Build: gcc -shared -fPIC -O2 -o winpaths.so winpaths.c -ldl */
 #undef _FORTIFY_SOURCE
 #define _GNU_SOURCE
@@ -125,22 +125,31 @@ int mkdir(const char *p, mode_t m)
     return real(q, m);
 }
 
-/* Process starts: the program path and argv[0]; other arguments are the callee's business. */
-static char *const *fixargv(char *const *argv, char *b, char **copy, size_t max)
+/* Process starts: the program path, argv[0], and any other argument that names an existing
+ * file once its "\" are turned (Mono starts a managed .exe as "mono <path> ..." and takes the
+ * program's folder from that argument). */
+static char *const *fixargv(char *const *argv, char **copy, size_t max)
 {
-    size_t n = 0;
-    if (!argv || !argv[0] || fix(argv[0], b) == argv[0]) return argv;
+    size_t i, n = 0;
+    int changed = 0;
+    struct stat s;
+    char b[PATH_MAX];
+    if (!argv) return argv;
     while (argv[n]) n++;
     if (n >= max) return argv;
     memcpy(copy, argv, (n + 1) * sizeof *copy);
-    copy[0] = b;
-    return copy;
+    for (i = 0; i < n; i++)
+        if (fix(argv[i], b) != argv[i] && (i == 0 || stat(b, &s) == 0)) {
+            copy[i] = strdup(b);
+            changed = 1;
+        }
+    return changed ? copy : argv;
 }
 #define EXEC(name, envdecl, envarg) \
     int name(const char *p, char *const argv[] envdecl) { \
-        B2; char *copy[4096]; \
+        B1; char *copy[4096]; \
         REAL(int, name, (const char *, char *const * envdecl)); \
-        return real(fix(p, b1), fixargv(argv, b2, copy, 4096) envarg); }
+        return real(fix(p, b1), fixargv(argv, copy, 4096) envarg); }
 #define COMMA ,
 EXEC(execve, COMMA char *const *e, COMMA e)
 EXEC(execv, , )

@@ -3,8 +3,8 @@
 # them: both programs in "run/C/Program Files (x86)/FenbeNex/Client Updater", the working folder
 # run/C standing for the system drive (the programs' drive is "" on this host), the shared
 # library stand-in in run/bin (..\bin of the working folder), the Windows path shim preloaded,
-# the SQL Server stand-in on port 1433 when nothing answers there, and Xvfb when there is no
-# display.  Usage: bash start.sh RenmeVo|BrinoVex [arguments]
+# the SQL Server stand-in on port 1433 when nothing answers there, and Xvfb on :77 when there is
+# no display.  Usage: bash start.sh RenmeVo|BrinoVex [arguments]
 set -e
 top=$(cd "$(dirname "$0")" && pwd)
 prog=$1; shift
@@ -18,6 +18,11 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
   sleep 2
 fi
 cd "$run/C"
+export MONO_EVENTLOG_TYPE="local:$run/eventlog"
 export LD_PRELOAD="$top/stubs/winpaths/winpaths.so"
-if [ -z "${DISPLAY:-}" ]; then set -- xvfb-run -a mono "$dir/$prog.exe" "$@"; else set -- mono "$dir/$prog.exe" "$@"; fi
-exec "$@"
+if [ -z "${DISPLAY:-}" ]; then
+  # A display that outlives this program, for the other program it starts.
+  export DISPLAY=:77
+  [ -e /tmp/.X11-unix/X77 ] || { Xvfb :77 -screen 0 1024x768x24 >/dev/null 2>&1 & sleep 1; }
+fi
+exec mono "$dir/$prog.exe" "$@"

@@ -8,4 +8,5 @@ gcc -shared -fPIC -O2 -o stubs/winpaths/winpaths.so stubs/winpaths/winpaths.c -l
 dotnet build Updater.slnx
 state=$(mktemp -d)
 export MONO_REGISTRY_PATH="$state/registry" MONO_EVENTLOG_TYPE="local:$state/eventlog"
-LD_PRELOAD="$PWD/stubs/winpaths/winpaths.so" xvfb-run -a -s "-ac -screen 0 1024x768x24" dotnet test tests/Tests.vbproj --no-build
+LD_PRELOAD="$PWD/stubs/winpaths/winpaths.so" xvfb-run -a -s "-ac -screen 0 1024x768x24" dotnet test tests/Tests.vbproj --no-build | tee "$state/test.log"
+sed -n 's/.*Failed: *\([0-9]*\), Passed: *\([0-9]*\),.*/tests: \2 passed, \1 failed/p' "$state/test.log"

@@ -7,7 +7,7 @@ Public Class RenmeVoJobs
         NewDrive()
         Using p = StartProgram(BuiltExe("RenmeVo"), "", "65534")
             Assert.True(WaitFor(Function() WindowNames().Contains("FenbeNex Client Updater"), 60))
-            Process.Start("xdotool", "search --name ""FenbeNex Client Updater"" key Return").WaitForExit()
+            Process.Start("xdotool", "search --onlyvisible --name ""FenbeNex Client Updater"" key Return").WaitForExit()
             Assert.True(p.WaitForExit(30000))
         End Using
         Using p = StartProgram(BuiltExe("RenmeVo"), "-MS", "65534")

@@ -4,23 +4,16 @@ Namespace DevExpress.LookAndFeel
 
     Public Enum LookAndFeelStyle
         Flat = 0
-        UltraFlat = 1
-        Style3D = 2
-        Office2003 = 3
-        Skin = 4
     End Enum
 
     Public Class UserLookAndFeel
-        Private Shared ReadOnly s_default As New UserLookAndFeel()
+        Friend Sub New()
+        End Sub
 
-        Public Shared ReadOnly Property [Default] As UserLookAndFeel
-            Get
-                Return s_default
-            End Get
-        End Property
+        Public Shared ReadOnly Property [Default] As New UserLookAndFeel()
 
         Public Property SkinName As String = "DevExpress Style"
-        Public Property Style As LookAndFeelStyle = LookAndFeelStyle.Skin
+        Public Property Style As LookAndFeelStyle
         Public Property UseDefaultLookAndFeel As Boolean = True
         Public Property UseWindowsXPTheme As Boolean
     End Class
@@ -29,10 +22,7 @@ Namespace DevExpress.LookAndFeel
     Public Class DefaultLookAndFeel
         Inherits System.ComponentModel.Component
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal container As System.ComponentModel.IContainer)
+        Public Sub New(Optional ByVal container As System.ComponentModel.IContainer = Nothing)
             If container IsNot Nothing Then container.Add(Me)
         End Sub
 

@@ -2,28 +2,17 @@
 ' editor controls), built on the matching WinForms controls.
 Namespace DevExpress.XtraEditors
 
-    ''' <summary>A skinnable form; here a plain Form with look-and-feel settings that are kept only.</summary>
+    ''' <summary>A skinnable form; here a plain Form that shows its Appearance colours, with look-and-feel settings kept only.</summary>
     Public Class XtraForm
         Inherits Form
 
-        Private ReadOnly m_lookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel()
-        Private ReadOnly m_appearance As New DevExpress.Utils.AppearanceObject()
+        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel()
+        Public ReadOnly Property Appearance As New DevExpress.Utils.AppearanceObject()
 
-        Public Sub New()
-            AddHandler m_appearance.Changed, Sub(s, e) m_appearance.ApplyTo(Me)
+        Protected Overrides Sub OnCreateControl()
+            Appearance.ApplyTo(Me)
+            MyBase.OnCreateControl()
         End Sub
-
-        Public ReadOnly Property LookAndFeel As DevExpress.LookAndFeel.UserLookAndFeel
-            Get
-                Return m_lookAndFeel
-            End Get
-        End Property
-
-        Public ReadOnly Property Appearance As DevExpress.Utils.AppearanceObject
-            Get
-                Return m_appearance
-            End Get
-        End Property
     End Class
 
     ''' <summary>Message box that asks the user and returns the chosen DialogResult.</summary>
@@ -49,30 +38,28 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    ''' <summary>A label that sizes itself to its text, with an Appearance for its colours and font.</summary>
+    ''' <summary>A label that sizes itself to its text, with an Appearance for its colours.</summary>
     Public Class LabelControl
         Inherits Label
-
-        Private ReadOnly m_appearance As New DevExpress.Utils.AppearanceObject()
 
         Public Sub New()
             AutoSize = True
             BackColor = Color.Transparent
-            AddHandler m_appearance.Changed, Sub(s, e) m_appearance.ApplyTo(Me)
         End Sub
 
-        Public ReadOnly Property Appearance As DevExpress.Utils.AppearanceObject
-            Get
-                Return m_appearance
-            End Get
-        End Property
+        Public ReadOnly Property Appearance As New DevExpress.Utils.AppearanceObject()
+
+        Protected Overrides Sub OnCreateControl()
+            Appearance.ApplyTo(Me)
+            MyBase.OnCreateControl()
+        End Sub
     End Class
 
     Public Class PanelControl
         Inherits Panel
         Implements System.ComponentModel.ISupportInitialize
 
-        Private m_borderStyle As DevExpress.XtraEditors.Controls.BorderStyles = DevExpress.XtraEditors.Controls.BorderStyles.Default
+        Private m_borderStyle As DevExpress.XtraEditors.Controls.BorderStyles
 
         Public Sub New()
             MyBase.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
@@ -88,10 +75,8 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        ''' <summary>The designer brackets the panel's settings with BeginInit and EndInit; nothing waits for them.</summary>
+        Private Sub Initialize() Implements System.ComponentModel.ISupportInitialize.BeginInit, System.ComponentModel.ISupportInitialize.EndInit
         End Sub
     End Class
 
@@ -100,10 +85,8 @@ Namespace DevExpress.XtraEditors
         Inherits GroupBox
         Implements System.ComponentModel.ISupportInitialize
 
-        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        ''' <summary>The designer brackets the group's settings with BeginInit and EndInit; nothing waits for them.</summary>
+        Private Sub Initialize() Implements System.ComponentModel.ISupportInitialize.BeginInit, System.ComponentModel.ISupportInitialize.EndInit
         End Sub
     End Class
 
@@ -111,119 +94,68 @@ Namespace DevExpress.XtraEditors
     Public Class CheckEdit
         Inherits CheckBox
 
-        Private ReadOnly m_properties As New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit()
-
         Public Sub New()
-            AddHandler m_properties.PropertiesChanged, AddressOf OnPropertiesChanged
+            AddHandler Properties.PropertiesChanged, Sub(s, e) Text = Properties.Caption
         End Sub
 
-        Public ReadOnly Property Properties As DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
-            Get
-                Return m_properties
-            End Get
-        End Property
-
-        Private Sub OnPropertiesChanged(ByVal sender As Object, ByVal e As EventArgs)
-            Text = m_properties.Caption
-            AutoCheck = Not m_properties.ReadOnly
-            m_properties.Appearance.ApplyTo(Me)
-        End Sub
+        Public ReadOnly Property Properties As New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit()
     End Class
 
     ''' <summary>A set of radio buttons built from Properties.Items, stacked from the top.</summary>
     Public Class RadioGroup
         Inherits Panel
 
-        Private ReadOnly m_properties As New DevExpress.XtraEditors.Repository.RepositoryItemRadioGroup()
         Private ReadOnly m_buttons As New List(Of RadioButton)
         Private m_selectedIndex As Integer = -1
-        Private m_updating As Boolean
 
         Public Sub New()
             SetStyle(ControlStyles.SupportsTransparentBackColor, True)
             MyBase.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-            AddHandler m_properties.PropertiesChanged, AddressOf OnPropertiesChanged
+            AddHandler Properties.PropertiesChanged, AddressOf OnPropertiesChanged
         End Sub
 
-        Public ReadOnly Property Properties As DevExpress.XtraEditors.Repository.RepositoryItemRadioGroup
-            Get
-                Return m_properties
-            End Get
-        End Property
+        Public ReadOnly Property Properties As New DevExpress.XtraEditors.Repository.RepositoryItemRadioGroup()
 
         Public Property SelectedIndex As Integer
             Get
                 Return m_selectedIndex
             End Get
             Set(ByVal value As Integer)
-                If value < -1 OrElse value >= m_properties.Items.Count Then value = -1
-                If value = m_selectedIndex Then Return
+                If value < -1 OrElse value >= Properties.Items.Count Then value = -1
                 m_selectedIndex = value
                 SyncChecks()
             End Set
         End Property
 
-        Public Property EditValue As Object
-            Get
-                If m_selectedIndex < 0 Then Return Nothing
-                Return m_properties.Items(m_selectedIndex).Value
-            End Get
-            Set(ByVal value As Object)
-                Dim found As Integer = -1
-                For i As Integer = 0 To m_properties.Items.Count - 1
-                    If Object.Equals(m_properties.Items(i).Value, value) Then
-                        found = i
-                        Exit For
-                    End If
-                Next
-                SelectedIndex = found
-            End Set
-        End Property
-
         Private Sub OnPropertiesChanged(ByVal sender As Object, ByVal e As EventArgs)
-            MyBase.BorderStyle = DevExpress.XtraEditors.Repository.RepositoryItem.ToWinFormsBorder(m_properties.BorderStyle)
-            m_properties.Appearance.ApplyTo(Me)
-            If m_buttons.Count <> m_properties.Items.Count Then RebuildButtons()
-            For i As Integer = 0 To m_buttons.Count - 1
-                m_buttons(i).Text = m_properties.Items(i).Description
-                m_buttons(i).Enabled = Not m_properties.ReadOnly
-            Next
-            If m_selectedIndex >= m_properties.Items.Count Then m_selectedIndex = -1
-            SyncChecks()
-        End Sub
-
-        Private Sub RebuildButtons()
+            MyBase.BorderStyle = DevExpress.XtraEditors.Repository.RepositoryItem.ToWinFormsBorder(Properties.BorderStyle)
+            Properties.Appearance.ApplyTo(Me)
             SuspendLayout()
             For Each rb As RadioButton In m_buttons
                 Controls.Remove(rb)
                 rb.Dispose()
             Next
             m_buttons.Clear()
-            For i As Integer = 0 To m_properties.Items.Count - 1
+            For i As Integer = 0 To Properties.Items.Count - 1
                 Dim rb As New RadioButton()
                 rb.AutoCheck = False
                 rb.BackColor = Color.Transparent
+                rb.Text = Properties.Items(i).Description
                 rb.Tag = i
-                AddHandler rb.Click, AddressOf OnButtonClick
+                AddHandler rb.Click, Sub(s, args) SelectedIndex = CInt(CType(s, RadioButton).Tag)
                 m_buttons.Add(rb)
                 Controls.Add(rb)
             Next
             ResumeLayout(False)
             LayoutButtons()
-        End Sub
-
-        Private Sub OnButtonClick(ByVal sender As Object, ByVal e As EventArgs)
-            If m_properties.ReadOnly Then Return
-            SelectedIndex = CInt(CType(sender, RadioButton).Tag)
+            If m_selectedIndex >= Properties.Items.Count Then m_selectedIndex = -1
+            SyncChecks()
         End Sub
 
         Private Sub SyncChecks()
-            If m_updating Then Return
-            m_updating = True
             For i As Integer = 0 To m_buttons.Count - 1
                 m_buttons(i).Checked = (i = m_selectedIndex)
             Next
-            m_updating = False
         End Sub
 
         Protected Overrides Sub OnLayout(ByVal levent As LayoutEventArgs)
@@ -241,24 +173,19 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    ''' <summary>Shows the Image (or image bytes) held in EditValue, centred.</summary>
+    ''' <summary>Shows the Image held in EditValue, centred.</summary>
     Public Class PictureEdit
         Inherits PictureBox
 
-        Private ReadOnly m_properties As New DevExpress.XtraEditors.Repository.RepositoryItemPictureEdit()
         Private m_editValue As Object
 
         Public Sub New()
             SizeMode = PictureBoxSizeMode.CenterImage
             MyBase.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-            AddHandler m_properties.PropertiesChanged, AddressOf OnPropertiesChanged
+            AddHandler Properties.PropertiesChanged, AddressOf OnPropertiesChanged
         End Sub
 
-        Public ReadOnly Property Properties As DevExpress.XtraEditors.Repository.RepositoryItemPictureEdit
-            Get
-                Return m_properties
-            End Get
-        End Property
+        Public ReadOnly Property Properties As New DevExpress.XtraEditors.Repository.RepositoryItemPictureEdit()
 
         Public Property EditValue As Object
             Get
@@ -266,56 +193,27 @@ Namespace DevExpress.XtraEditors
             End Get
             Set(ByVal value As Object)
                 m_editValue = value
-                Image = ToImage(value)
+                Image = TryCast(value, Image)
             End Set
         End Property
 
-        Friend Shared Function ToImage(ByVal value As Object) As Image
-            If TypeOf value Is Image Then Return CType(value, Image)
-            If TypeOf value Is Byte() Then
-                Dim bytes As Byte() = CType(value, Byte())
-                If bytes.Length = 0 Then Return Nothing
-                Try
-                    Return Image.FromStream(New System.IO.MemoryStream(bytes))
-                Catch ex As ArgumentException
-                    Return Nothing
-                End Try
-            End If
-            Return Nothing
-        End Function
-
         Private Sub OnPropertiesChanged(ByVal sender As Object, ByVal e As EventArgs)
-            MyBase.BorderStyle = DevExpress.XtraEditors.Repository.RepositoryItem.ToWinFormsBorder(m_properties.BorderStyle)
-            m_properties.Appearance.ApplyTo(Me)
+            MyBase.BorderStyle = DevExpress.XtraEditors.Repository.RepositoryItem.ToWinFormsBorder(Properties.BorderStyle)
+            Properties.Appearance.ApplyTo(Me)
         End Sub
     End Class
 
-    ''' <summary>A progress bar whose range and step come from Properties; Position (or EditValue) is the value.</summary>
+    ''' <summary>A progress bar whose range and style come from Properties (applied at EndInit and with each EditValue), showing EditValue.</summary>
     Public Class ProgressBarControl
         Inherits ProgressBar
 
-        Private ReadOnly m_properties As New DevExpress.XtraEditors.Repository.RepositoryItemProgressBar()
         Private m_position As Integer
 
         Public Sub New()
-            AddHandler m_properties.PropertiesChanged, AddressOf OnPropertiesChanged
+            AddHandler Properties.PropertiesChanged, Sub(s, e) ShowPosition()
         End Sub
 
-        Public ReadOnly Property Properties As DevExpress.XtraEditors.Repository.RepositoryItemProgressBar
-            Get
-                Return m_properties
-            End Get
-        End Property
-
-        Public Property Position As Integer
-            Get
-                Return m_position
-            End Get
-            Set(ByVal value As Integer)
-                m_position = Math.Max(m_properties.Minimum, Math.Min(m_properties.Maximum, value))
-                MyBase.Value = m_position
-            End Set
-        End Property
+        Public ReadOnly Property Properties As New DevExpress.XtraEditors.Repository.RepositoryItemProgressBar()
 
         Public Property EditValue As Object
             Get
@@ -323,19 +221,21 @@ Namespace DevExpress.XtraEditors
             End Get
             Set(ByVal value As Object)
                 If value Is Nothing OrElse IsDBNull(value) Then
-                    Position = m_properties.Minimum
+                    m_position = Properties.Minimum
                 Else
-                    Position = CInt(value)
+                    m_position = CInt(value)
                 End If
+                ShowPosition()
             End Set
         End Property
 
-        Private Sub OnPropertiesChanged(ByVal sender As Object, ByVal e As EventArgs)
-            MyBase.Minimum = Math.Min(m_properties.Minimum, m_properties.Maximum)
-            MyBase.Maximum = m_properties.Maximum
-            MyBase.Step = m_properties.Step
-            MyBase.Style = If(m_properties.ProgressViewStyle = DevExpress.XtraEditors.Controls.ProgressViewStyle.Solid, ProgressBarStyle.Continuous, ProgressBarStyle.Blocks)
-            Position = m_position
+        Private Sub ShowPosition()
+            MyBase.Minimum = Math.Min(Properties.Minimum, Properties.Maximum)
+            MyBase.Maximum = Properties.Maximum
+            MyBase.Step = Properties.Step
+            MyBase.Style = If(Properties.ProgressViewStyle = DevExpress.XtraEditors.Controls.ProgressViewStyle.Solid, ProgressBarStyle.Continuous, ProgressBarStyle.Blocks)
+            m_position = Math.Max(MyBase.Minimum, Math.Min(MyBase.Maximum, m_position))
+            MyBase.Value = m_position
         End Sub
     End Class
 
@@ -346,12 +246,10 @@ Namespace DevExpress.XtraEditors
     Public Class ComboBoxEdit
         Inherits UserControl
 
-        Private ReadOnly m_properties As New DevExpress.XtraEditors.Repository.RepositoryItemComboBox()
         Private ReadOnly m_combo As New ComboBox()
         Private ReadOnly m_buttonPanel As New FlowLayoutPanel()
-        Private ReadOnly m_buttonMap As New Dictionary(Of Button, DevExpress.XtraEditors.Controls.EditorButton)
 
-        Public Event ButtonClick As DevExpress.XtraEditors.Controls.ButtonPressedEventHandler
+        Public Event ButtonClick(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs)
 
         Public Sub New()
             m_combo.DropDownStyle = ComboBoxStyle.DropDown
@@ -364,16 +262,12 @@ Namespace DevExpress.XtraEditors
             m_buttonPanel.Padding = Padding.Empty
             Controls.Add(m_combo)
             Controls.Add(m_buttonPanel)
-            AddHandler m_combo.TextChanged, AddressOf OnComboTextChanged
-            AddHandler m_properties.PropertiesChanged, Sub(s, e) RebuildButtons()
-            AddHandler m_properties.Items.CollectionChanged, Sub(s, e) SyncItems()
+            AddHandler m_combo.TextChanged, Sub(s, e) OnTextChanged(EventArgs.Empty)
+            AddHandler Properties.PropertiesChanged, Sub(s, e) SyncButtons()
+            AddHandler Properties.Items.Changed, Sub(s, e) SyncItems()
         End Sub
 
-        Public ReadOnly Property Properties As DevExpress.XtraEditors.Repository.RepositoryItemComboBox
-            Get
-                Return m_properties
-            End Get
-        End Property
+        Public ReadOnly Property Properties As New DevExpress.XtraEditors.Repository.RepositoryItemComboBox()
 
         Public Overrides Property Text As String
             Get
@@ -393,58 +287,58 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Private Sub OnComboTextChanged(ByVal sender As Object, ByVal e As EventArgs)
-            OnTextChanged(EventArgs.Empty)
-        End Sub
-
         Private Sub SyncItems()
-            Dim text As String = m_combo.Text
             m_combo.BeginUpdate()
             m_combo.Items.Clear()
-            For Each it As Object In m_properties.Items
+            For Each it As Object In Properties.Items
                 m_combo.Items.Add(it)
             Next
             m_combo.EndUpdate()
-            If m_properties.Items.Count = 0 Then m_combo.Text = String.Empty
+            If Properties.Items.Count = 0 Then m_combo.Text = String.Empty
         End Sub
 
-        Private Sub RebuildButtons()
-            For Each b As Button In m_buttonMap.Keys
-                m_buttonPanel.Controls.Remove(b)
-                b.Dispose()
+        ''' <summary>The buttons drawn at the right: all of Properties.Buttons but the Combo arrow.</summary>
+        Private Function ExtraButtons() As List(Of DevExpress.XtraEditors.Controls.EditorButton)
+            Dim list As New List(Of DevExpress.XtraEditors.Controls.EditorButton)
+            For Each eb As DevExpress.XtraEditors.Controls.EditorButton In Properties.Buttons
+                If eb.Kind <> DevExpress.XtraEditors.Controls.ButtonPredefines.Combo Then list.Add(eb)
             Next
-            m_buttonMap.Clear()
-            For Each eb As DevExpress.XtraEditors.Controls.EditorButton In m_properties.Buttons
-                If eb.Kind = DevExpress.XtraEditors.Controls.ButtonPredefines.Combo Then Continue For
-                Dim b As New Button()
-                b.Margin = Padding.Empty
-                b.UseVisualStyleBackColor = True
-                m_buttonMap(b) = eb
-                ApplyButton(b, eb)
-                AddHandler eb.Changed, Sub(s, e)
-                                           If Not b.IsDisposed AndAlso m_buttonMap.ContainsKey(b) Then ApplyButton(b, eb)
-                                       End Sub
-                AddHandler b.Click, AddressOf OnEditorButtonClick
-                m_buttonPanel.Controls.Add(b)
-            Next
-        End Sub
+            Return list
+        End Function
 
-        Private Sub ApplyButton(ByVal b As Button, ByVal eb As DevExpress.XtraEditors.Controls.EditorButton)
+        ''' <summary>Keeps one WinForms button per extra button, in order, showing its image, caption or "...".</summary>
+        Private Sub SyncButtons()
+            Dim extra As List(Of DevExpress.XtraEditors.Controls.EditorButton) = ExtraButtons()
+            While m_buttonPanel.Controls.Count > extra.Count
+                Dim surplus As Control = m_buttonPanel.Controls(m_buttonPanel.Controls.Count - 1)
+                m_buttonPanel.Controls.Remove(surplus)
+                surplus.Dispose()
+            End While
+            While m_buttonPanel.Controls.Count < extra.Count
+                Dim nb As New Button()
+                nb.Margin = Padding.Empty
+                nb.UseVisualStyleBackColor = True
+                AddHandler nb.Click, AddressOf OnEditorButtonClick
+                m_buttonPanel.Controls.Add(nb)
+            End While
             Dim h As Integer = Math.Max(m_combo.Height, 20)
-            b.Enabled = eb.Enabled
-            b.Visible = eb.Visible
-            b.Image = Nothing
-            b.Text = String.Empty
-            If eb.Image IsNot Nothing Then
-                b.Image = FitImage(eb.Image, h - 6)
-                b.Size = New Size(h, h)
-            ElseIf eb.Caption.Length > 0 Then
-                b.Text = eb.Caption
-                b.Size = New Size(TextRenderer.MeasureText(eb.Caption, b.Font).Width + 10, h)
-            Else
-                b.Text = "..."
-                b.Size = New Size(h, h)
-            End If
+            For i As Integer = 0 To extra.Count - 1
+                Dim eb As DevExpress.XtraEditors.Controls.EditorButton = extra(i)
+                Dim b As Button = CType(m_buttonPanel.Controls(i), Button)
+                b.Enabled = eb.Enabled
+                b.Image = Nothing
+                b.Text = String.Empty
+                If eb.Image IsNot Nothing Then
+                    b.Image = FitImage(eb.Image, h - 6)
+                    b.Size = New Size(h, h)
+                ElseIf eb.Caption.Length > 0 Then
+                    b.Text = eb.Caption
+                    b.Size = New Size(TextRenderer.MeasureText(eb.Caption, b.Font).Width + 10, h)
+                Else
+                    b.Text = "..."
+                    b.Size = New Size(h, h)
+                End If
+            Next
         End Sub
 
         Private Shared Function FitImage(ByVal img As Image, ByVal side As Integer) As Image
@@ -459,9 +353,10 @@ Namespace DevExpress.XtraEditors
         End Function
 
         Private Sub OnEditorButtonClick(ByVal sender As Object, ByVal e As EventArgs)
-            Dim eb As DevExpress.XtraEditors.Controls.EditorButton = Nothing
-            If m_buttonMap.TryGetValue(CType(sender, Button), eb) Then
-                RaiseEvent ButtonClick(Me, New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(eb))
+            Dim i As Integer = m_buttonPanel.Controls.IndexOf(CType(sender, Control))
+            Dim extra As List(Of DevExpress.XtraEditors.Controls.EditorButton) = ExtraButtons()
+            If i >= 0 AndAlso i < extra.Count Then
+                RaiseEvent ButtonClick(Me, New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(extra(i)))
             End If
         End Sub
     End Class

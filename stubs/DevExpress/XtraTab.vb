@@ -29,20 +29,13 @@ Namespace DevExpress.XtraTab
         Protected Overrides Sub OnControlAdded(ByVal e As ControlEventArgs)
             MyBase.OnControlAdded(e)
             If m_pendingPage IsNot Nothing AndAlso e.Control Is m_pendingPage Then
-                Dim page As XtraTabPage = m_pendingPage
                 m_pendingPage = Nothing
-                SelectedTab = page
+                SelectedTab = CType(e.Control, XtraTabPage)
             End If
         End Sub
 
-        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
-            If m_pendingPage IsNot Nothing AndAlso TabPages.Contains(m_pendingPage) Then
-                SelectedTab = m_pendingPage
-                m_pendingPage = Nothing
-            End If
+        ''' <summary>The designer brackets the settings with BeginInit and EndInit; a pending page is selected when it is added.</summary>
+        Private Sub Initialize() Implements System.ComponentModel.ISupportInitialize.BeginInit, System.ComponentModel.ISupportInitialize.EndInit
         End Sub
     End Class
 

@@ -1,0 +1,86 @@
+''' <summary>BrinoVex's jobs: renewing RenmeVo.exe (with its window and silently) and the password encryption.</summary>
+<Collection("Workstation")>
+Public Class BrinoVexJobs
+    Private Const RenewTarget As String = "\\Program Files\FenbeNex\Client Updater"
+
+    ''' <summary>B1: started as RenmeVo starts it, BrinoVex writes the server's RenmeVo.exe into the Client Updater folder, records it in Files.xml, reports success and starts RenmeVo again (which asks for its server); a second run downloads nothing.</summary>
+    <Fact>
+    Public Sub B1_RenewsClientUpdater()
+        Dim sDir As String = InstallBrinoVex(NewDrive())
+        Dim exe As Byte() = File.ReadAllBytes(BuiltExe("RenmeVo"))
+        ClearProducts()
+        AddProduct("RenmeVo.exe", #12/15/2026 12:00:00 PM#, RenewTarget, 0, "w", "ES", exe)
+        Dim filesXml As String = Path.Combine(CommonData, "Fenbenex", "Updater", "Files.xml")
+        If File.Exists(filesXml) Then File.Delete(filesXml)
+        Dim renmeVo As String = Path.Combine(sDir, "RenmeVo.exe")
+        Try
+            RunBrinoVex(sDir)
+            Assert.Equal(exe, File.ReadAllBytes(renmeVo))
+            Assert.Contains("<File>RenmeVo.exe</File>", File.ReadAllText(filesXml))
+            File.SetLastWriteTime(renmeVo, #1/1/2001#)
+            RunBrinoVex(sDir)
+            Assert.Equal(#1/1/2001#, File.GetLastWriteTime(renmeVo))
+        Finally
+            File.Delete(filesXml)
+        End Try
+    End Sub
+
+    ''' <summary>Runs BrinoVex with RenmeVo's argument text, answers its success message and cancels the server window of the RenmeVo it starts.</summary>
+    Private Sub RunBrinoVex(sDir As String)
+        WithProgram(Path.Combine(sDir, "BrinoVex.exe"), "data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE",
+                    Sub(p)
+                        Assert.True(WaitFor(Function() WindowNames().Contains("FenbeNex Client Updater Renew"), 60))
+                        PressKey("FenbeNex Client Updater Renew", "Return")
+                        Assert.True(p.WaitForExit(30000))
+                    End Sub)
+        Assert.True(WaitFor(Function() WindowNames().Contains("SQL Server Credentials"), 60))
+        PressKey("SQL Server Credentials", "Escape")
+        Assert.True(WaitFor(Function() Not WindowNames().Contains("SQL Server Credentials"), 30))
+    End Sub
+
+    ''' <summary>B1: a server database without the product table is reported, and nothing is renewed.</summary>
+    <Fact>
+    Public Sub B1_ReportsMissingTable()
+        Dim drive As String = NewDrive()
+        BrinoVex.ModStartUp.g_sConnectionString = "data source=" & Server & ";initial catalog=" & CatalogWithoutTables() & ";User Id=wisysuser;Password=x;POOLING=FALSE"
+        Using d As New Dialogs()
+            Dim f As New BrinoVex.frmMain()
+            f.Show()
+            Assert.True(WaitFor(Function() f.IsDisposed, 60))
+            Assert.Equal(2, d.Texts.Count)
+            Assert.StartsWith("GetDataSetwConn SQL Error:SELECT itemcode, fileversion, targetdir, register, filetype, Contract FROM wsProductUpdater", d.Texts(0))
+            Assert.Equal("Error Finding Table", d.Texts(1))
+        End Using
+        Assert.False(Directory.Exists(Path.Combine(drive, "Program Files (x86)")))
+    End Sub
+
+    ''' <summary>B2: the silent renew (-MS -R) replaces an older RenmeVo.exe by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R and logs each step.</summary>
+    <Fact>
+    Public Sub B2_SilentRenewReplacesOlderClientUpdater()
+        Dim sDir As String = InstallBrinoVex(NewDrive())
+        Dim built As Byte() = File.ReadAllBytes(BuiltExe("RenmeVo"))
+        Dim renmeVo As String = Path.Combine(sDir, "RenmeVo.exe")
+        File.WriteAllBytes(renmeVo, Patched(built, "4.2026.1215.1200", "4.2020.0101.1200"))
+        ClearProducts()
+        AddProduct("RenmeVo.exe", #12/15/2026 12:00:00 PM#, RenewTarget, 0, "w", "ES", built)
+        For Each bOlder In {True, False}
+            Dim before As Integer = EventMessages().Count
+            WithProgram(Path.Combine(sDir, "BrinoVex.exe"), "-MS -R" & Server, Sub(p) Assert.True(p.WaitForExit(60000)))
+            Assert.True(WaitFor(Function() EventMessages().Skip(before).Contains("RenmeVo.clsSilent: Error: Unable to find License Type."), 60))
+            Dim log As List(Of String) = EventMessages().Skip(before).ToList()
+            Assert.Contains("BrinoVex.clsSilentRenew: WCR @Run:: DEBUG - needed RenmeVo to be updated: " & bOlder, log)
+            Assert.Contains("BrinoVex.clsSilentRenew: WCR @LaunchUpdater():: DEBUG - Arguments: -MS -R" & Server, log)
+            Assert.Equal(built, File.ReadAllBytes(renmeVo))
+        Next
+    End Sub
+
+    ''' <summary>B3: each character becomes four hex digits (its code times the key's sum, 511), and Decrypt reverses it.</summary>
+    <Fact>
+    Public Sub B3_EncryptDecrypt()
+        Assert.Equal("81BF", BrinoVex.Encryption.Encrypt("A"))
+        Dim sSecret As String = "Pass word 1!"
+        Dim sHex As String = BrinoVex.Encryption.Encrypt(sSecret)
+        Assert.Matches("^[0-9A-F]{48}$", sHex)
+        Assert.Equal(sSecret, BrinoVex.Encryption.Decrypt(sHex))
+    End Sub
+End Class

@@ -30,8 +30,7 @@ Public Class BrinoVexJobs
         WithProgram(Path.Combine(sDir, "BrinoVex.exe"), "data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE",
                     Sub(p)
                         Assert.True(WaitFor(Function() WindowNames().Contains("FenbeNex Client Updater Renew"), 60))
-                        PressKey("FenbeNex Client Updater Renew", "Return")
-                        Assert.True(p.WaitForExit(30000))
+                        Assert.True(PressUntilExit(p, "FenbeNex Client Updater Renew", "Return"))
                     End Sub)
         Assert.True(WaitFor(Function() WindowNames().Contains("SQL Server Credentials"), 60))
         PressKey("SQL Server Credentials", "Escape")

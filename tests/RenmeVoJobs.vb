@@ -4,13 +4,15 @@ Public Class RenmeVoJobs
     ''' <summary>R1: without administrator rights the program warns and stops; silent mode stops without a word.</summary>
     <Fact>
     Public Sub R1_RefusesToRunWithoutAdministratorRights()
-        NewDrive()
-        Using p = StartProgram(BuiltExe("RenmeVo"), "", "65534")
+        Dim sExe As String = Path.Combine(NewDrive(), "RenmeVo.exe") ' a copy that the unprivileged user can read
+        For Each sFile In Directory.GetFiles(Path.GetDirectoryName(BuiltExe("RenmeVo")))
+            File.Copy(sFile, Path.Combine(Environment.CurrentDirectory, Path.GetFileName(sFile)))
+        Next
+        Using p = StartProgram(sExe, "", "65534")
             Assert.True(WaitFor(Function() WindowNames().Contains("FenbeNex Client Updater"), 60))
-            Process.Start("xdotool", "search --onlyvisible --name ""FenbeNex Client Updater"" key Return").WaitForExit()
-            Assert.True(p.WaitForExit(30000))
+            Assert.True(PressUntilExit(p, "FenbeNex Client Updater", "Return"))
         End Using
-        Using p = StartProgram(BuiltExe("RenmeVo"), "-MS", "65534")
+        Using p = StartProgram(sExe, "-MS", "65534")
             Assert.True(p.WaitForExit(60000))
         End Using
         Assert.DoesNotContain("SQL Server Credentials", WindowNames())
@@ -35,8 +37,7 @@ Public Class RenmeVoJobs
         ResetRenmeVo()
         NewDrive()
         Dim startup As String = Path.Combine(CommonData, "Fenbenex", "Agility", "Startup.xml")
-        If File.Exists(startup) Then File.Delete(startup)
-        Directory.CreateDirectory(Path.GetDirectoryName(startup)) ' as Agility installs it: the code makes it through FileInfo.Directory, which Mono does not split at "\"
+        If Directory.Exists(Path.GetDirectoryName(startup)) Then Directory.Delete(Path.GetDirectoryName(startup), True)
         Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\FenbeNex").SetValue("UpdaterServer", "remembered")
         RenmeVo.GlobalMod.g_sServer = ""
         Dim offered As String = Nothing
@@ -175,7 +176,7 @@ Public Class RenmeVoJobs
             Dim f As New RenmeVo.frmMain()
             Dim h As IntPtr = f.Handle
             ClickMenu(f, "File", "Exit")
-            Assert.True(WaitFor(Function() f.IsDisposed, 5))
+            Assert.True(WaitFor(Function() f.IsDisposed, 5), "first " & d.AllText())
             Assert.Empty(d.Texts)
             Dim g As New RenmeVo.frmMain()
             h = g.Handle
@@ -184,7 +185,7 @@ Public Class RenmeVoJobs
             Assert.False(WaitFor(Function() g.IsDisposed, 2))
             d.Answer = DialogResult.Yes
             ClickMenu(g, "File", "Exit")
-            Assert.True(WaitFor(Function() g.IsDisposed, 5))
+            Assert.True(WaitFor(Function() g.IsDisposed, 5), "second " & d.AllText())
             Assert.Equal(2, d.Texts.Count)
             Assert.All(d.Texts, Sub(t) Assert.StartsWith("Are you sure you want to cancel the update?", t))
         End Using

@@ -52,8 +52,7 @@ Public Class SharedRules
                     Sub(p)
                         Assert.True(WaitFor(Function() WindowNames().Contains("OK"), 60))
                         Assert.DoesNotContain("SQL Server Credentials", WindowNames())
-                        PressKey("FenbeNex Client Updater", "Return")
-                        Assert.True(p.WaitForExit(60000))
+                        Assert.True(PressUntilExit(p, "FenbeNex Client Updater", "Return"))
                     End Sub)
         Assert.Equal(bRelaunch, WaitFor(Function() File.Exists(marker), If(bRelaunch, 20, 2)))
     End Sub
@@ -92,11 +91,6 @@ Public Module Workbench
     Public Sub RaiseLoad(f As Form)
         GetType(Form).GetMethod("OnLoad", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
-
-    ''' <summary>Calls a private method; ByRef arguments come back in args.</summary>
-    Public Function CallPrivate(o As Object, sName As String, ParamArray args() As Object) As Object
-        Return o.GetType().GetMethod(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(o, args)
-    End Function
 
     ''' <summary>A new drive (returned) whose working folder is its "C" subfolder, with the shared library (of that build) in ..\bin.</summary>
     Public Function NewDriveWithLibrary(Optional sBuild As String = "561") As String
@@ -139,9 +133,16 @@ Public Module Workbench
     ''' <summary>The event log's Application entries, as "source: message".</summary>
     Public Function EventMessages() As List(Of String)
         If Not Diagnostics.EventLog.Exists("Application") Then Return New List(Of String)
-        Using log As New Diagnostics.EventLog("Application")
-            Return log.Entries.Cast(Of Diagnostics.EventLogEntry)().Select(Function(e) e.Source & ": " & e.Message.Trim()).ToList()
-        End Using
+        For iTry As Integer = 1 To 20
+            Try
+                Using log As New Diagnostics.EventLog("Application")
+                    Return log.Entries.Cast(Of Diagnostics.EventLogEntry)().Select(Function(e) e.Source & ": " & e.Message.Trim()).ToList()
+                End Using
+            Catch ex As NullReferenceException ' an entry that another process is still writing
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Throw New TimeoutException("the event log stayed half-written")
     End Function
 
     ''' <summary>A database on the stand-in that holds no tables; returns its name.</summary>
@@ -149,6 +150,14 @@ Public Module Workbench
         StartSqlServer()
         File.WriteAllBytes(Path.Combine(DataDir, "NoTables.db"), {})
         Return "NoTables"
+    End Function
+
+    ''' <summary>Presses the key on the windows of that name until the program ends (a key sent before its window takes keys is lost).</summary>
+    Public Function PressUntilExit(p As Process, sWindow As String, sKey As String) As Boolean
+        Return WaitFor(Function()
+                           PressKey(sWindow, sKey)
+                           Return p.WaitForExit(500)
+                       End Function, 60)
     End Function
 
     ''' <summary>Sends a key to the windows of that name (another process's message box or dialog).</summary>

@@ -5,6 +5,17 @@
 Public Class Workstation
     Implements ICollectionFixture(Of Workstation), IDisposable
 
+    ''' <summary>Waits for the display: Xvfb may still be starting when the first test runs.</summary>
+    Public Sub New()
+        For iTry As Integer = 1 To 60
+            Using p = Process.Start(New ProcessStartInfo("xdotool", "getdisplaygeometry") With {.UseShellExecute = False, .RedirectStandardError = True})
+                p.WaitForExit()
+                If p.ExitCode = 0 Then Exit For
+            End Using
+            Threading.Thread.Sleep(500)
+        Next
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If sqlServer IsNot Nothing AndAlso Not sqlServer.HasExited Then sqlServer.Kill()
     End Sub

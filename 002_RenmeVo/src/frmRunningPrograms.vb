@@ -12,7 +12,7 @@ Public Class frmRunningPrograms
     ''' <remarks></remarks>
     Public dsFiles As DataSet
     Dim dtPrograms As DataTable
-    Dim iIndex As Int16 = 0
+    Dim iIndex As Integer = 0
 
 
     Sub FillPrograms()

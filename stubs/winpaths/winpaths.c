@@ -3,9 +3,9 @@
  * relative to the working folder). Under Mono, "\" is an ordinary name character, so folders
  * come out as one odd name. Preloaded with LD_PRELOAD into mono, this library turns every "\"
  * into "/" in the path arguments of the libc calls Mono (runtime, libmono-native,
- * libMonoPosixHelper) makes for files, folders and process starts. A mkdir whose path had "\"
- * also makes the missing parent folders, since Mono checked the parents under the "\" name,
- * and a new *.exe file gets execute bits, as Windows starts any .exe.
+ * libMonoPosixHelper) makes for files, folders and process starts. A mkdir or a file creation
+ * whose path had "\" also makes the missing parent folders, since Mono checked the parents
+ * under the "\" name, and a new *.exe file gets execute bits, as Windows starts any .exe.
  * Of a process's arguments, argv[0] and those that name an existing file are turned too.
  * Build: gcc -shared -fPIC -O2 -o winpaths.so winpaths.c -ldl */
 #undef _FORTIFY_SOURCE
@@ -108,20 +108,35 @@ WRAP2(symlink, target, name)
 
 /* open and friends take a mode only with O_CREAT or O_TMPFILE. */
 #define MODE(f) mode_t m = 0; if ((f) & (O_CREAT | O_TMPFILE)) { va_list a; va_start(a, f); m = exe(p, va_arg(a, int)); va_end(a); }
-int open(const char *p, int f, ...) { B1; MODE(f); REAL(int, open, (const char *, int, mode_t)); return real(fix(p, b1), f, m); }
-int open64(const char *p, int f, ...) { B1; MODE(f); REAL(int, open64, (const char *, int, mode_t)); return real(fix(p, b1), f, m); }
+/* Windows makes "a\b\c" as three folders, and code makes a file's folder before the file;
+ * Mono looked for the parents under the "\" name, so a mkdir or a file creation whose path had
+ * "\" makes the missing folders above it. */
+static void parents(char *q)
+{
+    char *s;
+    REAL(int, mkdir, (const char *, mode_t));
+    for (s = q + 1; (s = strchr(s, '/')); *s++ = '/') { *s = 0; real(q, 0777); }
+}
+#define OPEN(name) \
+    int name(const char *p, int f, ...) { \
+        B1; MODE(f); const char *q = fix(p, b1); int r; \
+        REAL(int, name, (const char *, int, mode_t)); \
+        r = real(q, f, m); \
+        if (r < 0 && q != p && (f & O_CREAT) && errno == ENOENT) { parents(b1); r = real(q, f, m); } \
+        return r; }
+OPEN(open)
+OPEN(open64)
 int openat(int d, const char *p, int f, ...) { B1; MODE(f); REAL(int, openat, (int, const char *, int, mode_t)); return real(d, fix(p, b1), f, m); }
 int openat64(int d, const char *p, int f, ...) { B1; MODE(f); REAL(int, openat64, (int, const char *, int, mode_t)); return real(d, fix(p, b1), f, m); }
 
-/* Windows makes "a\b\c" as three folders; Mono only made sure "a\b"'s parent existed. */
 int mkdir(const char *p, mode_t m)
 {
-    B1; char *s;
+    B1;
     const char *q = fix(p, b1);
     REAL(int, mkdir, (const char *, mode_t));
     int r = real(q, m);
     if (r == 0 || q == p || errno != ENOENT) return r;
-    for (s = b1 + 1; (s = strchr(s, '/')); *s++ = '/') { *s = 0; real(b1, m | S_IWUSR | S_IXUSR); }
+    parents(b1);
     return real(q, m);
 }
 

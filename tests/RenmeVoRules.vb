@@ -255,7 +255,7 @@ Public Class RenmeVoRules
         Dim p As Process = Process.Start(Path.Combine(sDrive, sName), "120")
         AddProduct(sName & ".exe", V, "Acme", 0, "w", "ES", Bytes(10, 1))
         AddProduct("setup.exe", V, "Runtimes", 0, "r", "ES", Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "echo ran > runtime-ran.txt" & vbLf))
-        Dim sInterop As String = AddInterop()
+        Dim served As New InteropServed()
         Assert.Equal(1, ListFiles("Exact"))
         Try
             Using d As New Dialogs(), f As New RenmeVo.frmMain()
@@ -271,7 +271,7 @@ Public Class RenmeVoRules
             Assert.Equal({"PES" & sName & ".exew=" & Inv(V), "PESsetup.exer=" & Inv(V)}, History())
         Finally
             If Not p.HasExited Then p.Kill()
-            File.Delete(sInterop)
+            served.Dispose()
         End Try
     End Sub
 
@@ -283,7 +283,7 @@ Public Class RenmeVoRules
         AddProduct("ok.txt", V, "", 0, "w", "ES", Bytes(10, 1))
         AddProduct("blocked.txt", V, "", 0, "w", "ES", Bytes(10, 2))
         Directory.CreateDirectory(Path.Combine("Exact", "blocked.txt"))
-        Dim sInterop As String = AddInterop()
+        Dim served As New InteropServed()
         Assert.Equal(2, ListFiles("Exact"))
         Try
             Using d As New Dialogs(DialogResult.Cancel), f As New RenmeVo.frmMain()
@@ -295,7 +295,7 @@ Public Class RenmeVoRules
             End Using
             Assert.Equal({"PESok.txtw=" & Inv(V)}, History())
         Finally
-            File.Delete(sInterop)
+            served.Dispose()
         End Try
     End Sub
 

@@ -103,7 +103,7 @@ Public Class RenmeVoUpdate
         AddProduct("Tool.exe", Version, "\\Program Files\Acme", 0, "w", "ES", tool)
         AddProduct("Readme.txt", Version, "", 0, "w", "ES", readme)
         AddProduct("Acme.lnk", Version, "\\Users\Public\Desktop", 0, "S", "ES", Text.Encoding.UTF8.GetBytes("TargetPath=C:\Program Files\Acme\Tool.exe" & vbCrLf & "WorkingDirectory=C:\Program Files\Acme" & vbCrLf))
-        Dim sInterop As String = AddInterop()
+        Dim served As New InteropServed()
         Assert.Equal(2, ListFiles("Exact"))
         Try
             Using d As New Dialogs(), f As New RenmeVo.frmMain()
@@ -116,14 +116,14 @@ Public Class RenmeVoUpdate
             End Using
             Assert.Equal(tool, File.ReadAllBytes(Path.Combine(sDrive, "Program Files (x86)", "Acme", "Tool.exe")))
             Assert.Equal(readme, File.ReadAllBytes(Path.Combine(sDrive, "Exact", "Readme.txt")))
-            Assert.Equal(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Interop.IWshRuntimeLibrary.dll")), File.ReadAllBytes(sInterop))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Interop.IWshRuntimeLibrary.dll")), File.ReadAllBytes(served.Copy))
             Assert.Equal({"TargetPath=C:\Program Files (x86)\Acme\Tool.exe", "WorkingDirectory=C:\Program Files (x86)\Acme"}, File.ReadAllLines(Path.Combine(sDrive, "Users", "Public", "Desktop", "Acme.lnk")))
             Assert.Equal({"PESReadme.txtw=" & Inv(Version), "PESTool.exew=" & Inv(Version)}, History())
             Dim curVer = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex\CurVer\PES")
             Assert.Equal({"3.0.12", "3.0", "12"}, {"", "Version", "Batch"}.Select(Function(s) CStr(curVer.GetValue(s))).ToArray())
             Assert.Equal(0, ListFiles("Exact"))
         Finally
-            File.Delete(sInterop)
+            served.Dispose()
         End Try
     End Sub
 
@@ -190,12 +190,6 @@ Friend Module RenmeVoWorkstation
         Dim ds As DataSet = RenmeVo.GlobalMod.GetDataSetwConn(RenmeVo.GlobalMod.BuildSqlString(RenmeVo.GlobalMod.g_sMacVersion, " <> 'RenmeVo.exe' "))
         Assert.Equal(0L, RenmeVo.GlobalMod.FillDataSet(ds, iCount, RenmeVo.GlobalMod.g_sWinDrive, sBase, sBase, "", Environment.UserName, False, 0, sErr))
         Return iCount
-    End Function
-
-    ''' <summary>The shortcut interop that UpdateClient downloads beside the program; returns where it lands here.</summary>
-    Function AddInterop() As String
-        AddProduct("Interop.IWshRuntimeLibrary.dll", Now, "", 0, "w", "Prog", File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Interop.IWshRuntimeLibrary.dll")))
-        Return Path.Combine(Application.StartupPath, "Interop.IWshRuntimeLibrary.dll")
     End Function
 
     ''' <summary>Files.xml as "File=AttachmentDateTime" lines, sorted.</summary>

@@ -180,14 +180,14 @@ End Module
 ''' </summary>
 Public Class InteropServed
     Implements IDisposable
-    Private ReadOnly sCopy As String = Path.Combine(Application.StartupPath, "Interop.IWshRuntimeLibrary.dll")
-    Private ReadOnly bExisted As Boolean = File.Exists(sCopy)
+    Public ReadOnly Copy As String = Path.Combine(Application.StartupPath, "Interop.IWshRuntimeLibrary.dll")
+    Private ReadOnly bExisted As Boolean = File.Exists(Copy)
 
     Public Sub New()
         AddProduct("Interop.IWshRuntimeLibrary.dll", #1/1/2026#, "", 0, "w", "Prog", File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Interop.IWshRuntimeLibrary.dll")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not bExisted AndAlso File.Exists(sCopy) Then File.Delete(sCopy)
+        If Not bExisted AndAlso File.Exists(Copy) Then File.Delete(Copy)
     End Sub
 End Class

@@ -53,7 +53,7 @@ Public Class BrinoVexJobs
         Assert.False(Directory.Exists(Path.Combine(drive, "Program Files (x86)")))
     End Sub
 
-    ''' <summary>B2: the silent renew (-MS -R) replaces an older RenmeVo.exe by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R and logs each step.</summary>
+    ''' <summary>B2: the silent renew (-MS -R) replaces an older RenmeVo.exe by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R, deletes its temporary copy and logs each step without an error.</summary>
     <Fact>
     Public Sub B2_SilentRenewReplacesOlderClientUpdater()
         Dim sDir As String = InstallBrinoVex(NewDrive())
@@ -70,6 +70,8 @@ Public Class BrinoVexJobs
             Assert.Contains("BrinoVex.clsSilentRenew: WCR @Run:: DEBUG - needed RenmeVo to be updated: " & bOlder, log)
             Assert.Contains("BrinoVex.clsSilentRenew: WCR @LaunchUpdater():: DEBUG - Arguments: -MS -R" & Server, log)
             Assert.Equal(built, File.ReadAllBytes(renmeVo))
+            Assert.False(File.Exists(Path.Combine(sDir, "RenmeVoTemp.exe")))
+            Assert.DoesNotContain(log, Function(m) m.StartsWith("BrinoVex.clsSilentRenew:") AndAlso m.Contains("Error"))
         Next
     End Sub
 

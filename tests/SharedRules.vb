@@ -116,7 +116,7 @@ Public Module Workbench
         Dim sDir As String = Path.Combine(drive, "Program Files (x86)", "FenbeNex", "Client Updater")
         Directory.CreateDirectory(sDir)
         Dim sBin As String = Path.GetDirectoryName(BuiltExe("BrinoVex"))
-        For Each sFile In Directory.GetFiles(sBin, "*.dll").Concat({BuiltExe("BrinoVex")})
+        For Each sFile In Directory.GetFiles(sBin, "*.dll").Concat({BuiltExe("BrinoVex"), BuiltExe("BrinoVex") & ".config"})
             File.Copy(sFile, Path.Combine(sDir, Path.GetFileName(sFile)))
         Next
         Return sDir

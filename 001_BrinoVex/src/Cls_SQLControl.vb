@@ -11,7 +11,7 @@ Class Cls_SQLControl
     Private pCls_Conn As SqlConnection
     Private pCls_Cmd As SqlCommand
     Private pBol_Conn As Boolean = False
-    Private Const FENBENEX_PASS As String = "<app-role-password>"
+    Private ReadOnly FENBENEX_PASS As String = System.Configuration.ConfigurationManager.AppSettings("AppRolePassword")
     Private Const FENBENEX_USER As String = "wisysapprole"
 #End Region
 #Region "Properties And Methods"
@@ -42,7 +42,7 @@ Class Cls_SQLControl
             Dim SQLCommand As SqlCommand = SQLConnection.CreateCommand()
             SQLCommand.Connection = SQLConnection
             If vWinAuth Then
-                SQLCommand.CommandText = "exec sp_setapprole 'wisysapprole', '<app-role-password>'"
+                SQLCommand.CommandText = "exec sp_setapprole '" & FENBENEX_USER & "', '" & FENBENEX_PASS & "'"
                 SQLCommand.ExecuteNonQuery()
             End If
 

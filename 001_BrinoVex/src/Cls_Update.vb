@@ -31,7 +31,7 @@ Friend Class Cls_Update
 
     End Function
     Function GetSystemDate() As Date
-        GetSystemDate = Format(Now, "1/1/1900 hh:mm:ss tt")
+        GetSystemDate = Date.Parse(Now.ToString("1/1/1900 hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
         GetSystemDate = DateAdd(DateInterval.Second, 1, GetSystemDate)
     End Function
     Function GetESInfo(ByRef vESServer As String, ByRef vESPath As String, ByRef vESDrive As String) As Boolean
@@ -109,7 +109,8 @@ Friend Class Cls_Update
             bReader.Close()
             lInt_Val = InStr(1, lStr_Text, CPROGLANG)
             lInt_Val = InStr(lInt_Val + 1, UCase(lStr_Text), "SERVER=")
-            lInt_B = InStr(lInt_Val + 1, lStr_Text, vbCr)
+            lInt_B = InStr(lInt_Val + 1, lStr_Text.Replace(vbCr, vbLf), vbLf)
+            If lInt_B = 0 Then lInt_B = Len(lStr_Text) + 1
             vProgServer = Mid(lStr_Text, lInt_Val + 7, lInt_B - lInt_Val - 7)
             ' If all are found then return true.
             If Not IsNothing(vProgServer) And Not IsNothing(vProgPath) And Not IsNothing(vProgDrive) Then
@@ -130,11 +131,11 @@ Friend Class Cls_Update
             If IsNothing(bReg) Then
                 ' We need to add the key
                 bReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-                bReg.CreateSubKey("FenbeNex")
+                bReg = bReg.CreateSubKey("FenbeNex")
             End If
         Catch ex As Exception
-            bReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-            bReg.CreateSubKey("FenbeNex")
+            ' Without the rights to write it, the key is only read (Nothing when it is missing).
+            bReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex")
         End Try
         Return bReg
     End Function
@@ -144,9 +145,11 @@ Friend Class Cls_Update
         Dim localFileStream As FileStream
         Try
             localFileStream = New System.IO.FileStream(sTargetDir, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            localFileStream.Write(sAttachment, 0, sAttachment.Length)
-            localFileStream.Flush()
-            localFileStream.Close()
+            Using localFileStream
+                localFileStream.Write(sAttachment, 0, sAttachment.Length)
+                localFileStream.Flush()
+                localFileStream.Close()
+            End Using
         Catch ex As Exception
             MsgBox("Create file error " & ex.Message)
             Return 0
@@ -160,9 +163,11 @@ Friend Class Cls_Update
         Try
 
             localFileStream = New System.IO.FileStream(sTargetDir, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-            localFileStream.Write(sAttachment, 0, sAttachment.Length)
-            localFileStream.Flush()
-            localFileStream.Close()
+            Using localFileStream
+                localFileStream.Write(sAttachment, 0, sAttachment.Length)
+                localFileStream.Flush()
+                localFileStream.Close()
+            End Using
         Catch ex As Exception
             If Err.Number = 57 Then
                 vMsg = "Cannot Copy File:" & vbCr & ex.Message

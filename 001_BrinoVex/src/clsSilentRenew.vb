@@ -20,7 +20,8 @@ Public Class clsSilentRenew
 
             Logger.WriteEntry(ToString() & " @New()")
         Catch objException As Exception
-            'Don't care.
+            'Without the rights to make its own source, the log keeps the existing Application source.
+            If Logger.Source = "" Then Logger.Source = "Application"
         End Try
     End Sub
 
@@ -51,7 +52,8 @@ Public Class clsSilentRenew
 
             '5. Compare versions: Package from SQL Server, if newer.
             '5.1. Package FenbenexCleintUpdater binary from the database.
-            If Date.Parse(sDBUpdaterVersion) > Date.Parse(sliteUpdaterVersion) Then
+            '    An empty installed version means no RenmeVo.exe yet, so it is written.
+            If sDBUpdaterVersion <> "" AndAlso (sliteUpdaterVersion = "" OrElse Date.Parse(sDBUpdaterVersion, Globalization.CultureInfo.InvariantCulture) > Date.Parse(sliteUpdaterVersion, Globalization.CultureInfo.InvariantCulture)) Then
                 oUpdate = New Cls_Update
                 bWriteFlag = (oUpdate.CreateFile(GetFenbenexPath() & "\RenmeVo.exe", byteAttachment) <> 0)
             End If
@@ -126,7 +128,7 @@ Public Class clsSilentRenew
                 sMid = Mid(sFinalVersion, 3)
                 sDate = sMid.Split("."c)
                 sMid = sDate(1).Substring(0, 2) & "/" & sDate(1).Substring(2, 2) & "/" & sDate(0) & " " & sDate(2).Substring(0, 2) & ":" & sDate(2).Substring(2, 2) & ":00"
-                sFinalVersion = Date.Parse(sMid).ToString
+                sFinalVersion = Date.Parse(sMid, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
             Else
                 Throw New Exception("The file [" & p_sFile & "] does not exist.")
             End If
@@ -178,6 +180,7 @@ Public Class clsSilentRenew
                 Logger.WriteEntry("WCR @LaunchUpdater():: Error - Could not locate the Fenbenex Client Updater binary. Please make sure this service is installed inside the [Program Files|Program Files (x86)]\[Fenbenex] directory.")
             End If
         Catch oEx As Exception
+            Logger.WriteEntry("WCR @LaunchUpdater():: Error: " & oEx.Message)
             Return -1
         End Try
         Return 0

@@ -37,9 +37,9 @@ Public Class BrinoVexJobs
         Assert.True(WaitFor(Function() Not WindowNames().Contains("SQL Server Credentials"), 30))
     End Sub
 
-    ''' <summary>B1: a server database without the product table is reported, and nothing is renewed.</summary>
+    ''' <summary>B1: a server database without the product table is reported (by the renew window and by the renew screen, which then closes), and so is a product row without its file; nothing is renewed.</summary>
     <Fact>
-    Public Sub B1_ReportsMissingTable()
+    Public Sub B1_ReportsMissingTableOrFile()
         Dim drive As String = NewDrive()
         BrinoVex.ModStartUp.g_sConnectionString = "data source=" & Server & ";initial catalog=" & CatalogWithoutTables() & ";User Id=wisysuser;Password=x;POOLING=FALSE"
         Using d As New Dialogs()
@@ -50,19 +50,49 @@ Public Class BrinoVexJobs
             Assert.StartsWith("GetDataSetwConn SQL Error:SELECT itemcode, fileversion, targetdir, register, filetype, Contract FROM wsProductUpdater", d.Texts(0))
             Assert.Equal("Error Finding Table", d.Texts(1))
         End Using
+        Using d As New Dialogs()
+            Dim r As New BrinoVex.frmClientRenew()
+            r.Show()
+            Assert.True(WaitFor(Function() r.IsDisposed, 60))
+            Assert.Equal(2, d.Texts.Count)
+            Assert.StartsWith("GetDataSetwConn SQL Error:SELECT itemcode", d.Texts(0))
+            Assert.Equal("Error finding table", d.Texts(1))
+        End Using
+        ClearProducts()
+        AddProduct("RenmeVo.exe", #12/15/2026 12:00:00 PM#, RenewTarget, 0, "w", "ES", Nothing)
+        BrinoVex.ModStartUp.g_sConnectionString = "data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=x;POOLING=FALSE"
+        Using d As New Dialogs()
+            Dim f As New BrinoVex.frmMain()
+            f.Show()
+            Assert.True(WaitFor(Function() f.IsDisposed, 60))
+            Assert.Equal(2, d.Texts.Count)
+            Assert.StartsWith("GetAttachment:", d.Texts(0))
+            Assert.Equal("Failed to Update the FenbeNex Client Updater", d.Texts(1))
+        End Using
         Assert.False(Directory.Exists(Path.Combine(drive, "Program Files (x86)")))
     End Sub
 
-    ''' <summary>B2: the silent renew (-MS -R) replaces an older RenmeVo.exe by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R, deletes its temporary copy and logs each step without an error.</summary>
+    ''' <summary>B1: the FenbeNex key is made under SOFTWARE when it is missing, and that key is handed back.</summary>
+    <Fact>
+    Public Sub B1_MakesFenbenexKey()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\FenbeNex", False)
+        Dim reg = New BrinoVex.Cls_Update().CreateFenbenexReg()
+        Assert.Equal("HKEY_LOCAL_MACHINE\SOFTWARE\FenbeNex", reg.Name, ignoreCase:=True)
+        reg.Close()
+    End Sub
+
+    ''' <summary>B2: the silent renew (-MS -R) installs a missing RenmeVo.exe, replaces an older one by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R, deletes its temporary copy and logs each step without an error.</summary>
     <Fact>
     Public Sub B2_SilentRenewReplacesOlderClientUpdater()
         Dim sDir As String = InstallBrinoVex(NewDrive())
         Dim built As Byte() = File.ReadAllBytes(BuiltExe("RenmeVo"))
         Dim renmeVo As String = Path.Combine(sDir, "RenmeVo.exe")
-        File.WriteAllBytes(renmeVo, Patched(built, "4.2026.1215.1200", "4.2020.0101.1200"))
+        Dim older As Byte() = Patched(built, "4.2026.1215.1200", "4.2020.0101.1200")
         ClearProducts()
         AddProduct("RenmeVo.exe", #12/15/2026 12:00:00 PM#, RenewTarget, 0, "w", "ES", built)
-        For Each bOlder In {True, False}
+        For Each installed In {Nothing, older, built}
+            Dim bOlder As Boolean = installed IsNot built
+            If installed IsNot Nothing Then File.WriteAllBytes(renmeVo, installed)
             Dim before As Integer = EventMessages().Count
             WithProgram(Path.Combine(sDir, "BrinoVex.exe"), "-MS -R" & Server, Sub(p) Assert.True(p.WaitForExit(60000)))
             Assert.True(WaitFor(Function() EventMessages().Skip(before).Contains("RenmeVo.clsSilent: Error: Unable to find License Type."), 60))
@@ -71,7 +101,7 @@ Public Class BrinoVexJobs
             Assert.Contains("BrinoVex.clsSilentRenew: WCR @LaunchUpdater():: DEBUG - Arguments: -MS -R" & Server, log)
             Assert.Equal(built, File.ReadAllBytes(renmeVo))
             Assert.False(File.Exists(Path.Combine(sDir, "RenmeVoTemp.exe")))
-            Assert.DoesNotContain(log, Function(m) m.StartsWith("BrinoVex.clsSilentRenew:") AndAlso m.Contains("Error"))
+            Assert.DoesNotContain(log, Function(m) m.StartsWith("BrinoVex.clsSilentRenew:") AndAlso m.Contains("Error") AndAlso Not (installed Is Nothing AndAlso m.EndsWith("RenmeVo.exe] does not exist.")))
         Next
     End Sub
 

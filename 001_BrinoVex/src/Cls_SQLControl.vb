@@ -31,7 +31,7 @@ Class Cls_SQLControl
     Public Function GetDataSetwDB(ByVal sSQL As String, ByVal vServer As String, ByVal vCatalog As String, ByVal vUser As String, ByVal vPass As String, ByVal vWinAuth As Boolean) As DataSet
         Dim SQLAdapter As New SqlDataAdapter
         Dim DataSet As New DataSet()
-        Dim SQLConnection As SqlConnection
+        Dim SQLConnection As SqlConnection = Nothing
         Try
             If vWinAuth Then
                 SQLConnection = New SqlConnection("data source=" & vServer & ";initial catalog=" & vCatalog & ";integrated security=SSPI;POOLING=FALSE")
@@ -60,6 +60,7 @@ Class Cls_SQLControl
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally
+            If Not IsNothing(SQLConnection) Then SQLConnection.Close()
         End Try
         Return DataSet
     End Function
@@ -139,6 +140,8 @@ Class Cls_SQLControl
             MsgBox("GetAttachment:" & ExSQL.Message & vbCrLf & sSQL & vbCrLf & Err.Number)
             vOk = False
         Catch E As System.Exception
+            MsgBox("GetAttachment:" & E.Message & vbCrLf & sSQL & vbCrLf & Err.Number)
+            vOk = False
         End Try
         Return ReturnValue
     End Function
@@ -389,6 +392,7 @@ Class Cls_SQLControl
                 RaiseEvent ProcessingFile("RenmeVo.exe", rowCount, sStatus)
                 If Updated Then SetFileDateTime("RenmeVo.exe", vFileDateTime)
             End If
+            If Not Updated Then Return 1
 
         Catch ExSQL As System.Data.SqlClient.SqlException
             MsgBox(ExSQL.Message, MsgBoxStyle.Exclamation, "FenbeNex Client Updater")
@@ -434,7 +438,7 @@ Class Cls_SQLControl
         Dim vreg As RegistryKey
 
         Try
-            vreg = Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
+            vreg = Registry.LocalMachine.CreateSubKey("SOFTWARE\FenbeNex")
             For Each row In dsFiles.Tables(0).Rows
                 bOKForDeskTop = True
                 rowCount += 1
@@ -524,6 +528,7 @@ Class Cls_SQLControl
                 End If
 
             Next
+            vreg.Close()
         Catch ExSQL As System.Data.SqlClient.SqlException
             MsgBox(ExSQL.Message, MsgBoxStyle.Exclamation, "FenbeNex Client Updater")
             Return 2
@@ -617,6 +622,7 @@ Class Cls_SQLControl
                         bOK = True
                 End Select
             End With
+            vForm.Dispose()
             Return bOK
         Catch ex As Exception
             Debug.Print("Error in GetDeskTop Validation " & ex.Message)

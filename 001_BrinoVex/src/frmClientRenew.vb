@@ -66,7 +66,7 @@ Public Class frmClientRenew
         If pCls_Sql.UpdateClient(pCls_Update, False, True, 0) = 0 Then
             Me.Hide()
             MsgBox("Successfully Renewed Client Updater", MsgBoxStyle.Information, "FenbeNex Client Updater Renew")
-            LaunchClientUpdater(g_sConnectionString, sLocalErrMsg)
+            If LaunchClientUpdater(g_sConnectionString, sLocalErrMsg) <> 0 Then MsgBox(sLocalErrMsg, MsgBoxStyle.Exclamation, "FenbeNex Client Updater Renew")
         End If
         ' The form closes whether or not the renewal succeeded.
         Me.Close()
@@ -79,6 +79,7 @@ Public Class frmClientRenew
         ' pStr_WinDrive is joined directly, so it must end with a separator, e.g. "C:\" gives
         ' "C:\Program Files\FenbeNex\...".
         Dim sClientUpdatePath As String = pStr_WinDrive & "Program Files\FenbeNex\Client Updater\RenmeVo.exe"
+        If g_is64Bit Then sClientUpdatePath = pStr_WinDrive & "Program Files (x86)\FenbeNex\Client Updater\RenmeVo.exe"
 
         Try
             If System.IO.File.Exists(sClientUpdatePath) = False Then
@@ -153,11 +154,12 @@ Public Class frmClientRenew
             If pCls_Sql.SetSqlConn(g_sConnectionString) = True Then
 
                 sMacVersion = ""
-                sSql = pCls_Sql.BuildSqlString()(sMacVersion)
+                sSql = pCls_Sql.BuildSqlString()
                 Ds_Updates = pCls_Sql.GetDataSetwConn(sSql)
 
                 If IsNothing(Ds_Updates) Then
                     Me.Close()
+                    Exit Sub
                 End If
 
 
@@ -166,6 +168,7 @@ Public Class frmClientRenew
                 If Ds_Updates.Tables.Count = 0 Then
                     MsgBox("Error finding table", MsgBoxStyle.OkOnly)
                     Me.Close()
+                    Exit Sub
                 End If
 
                 sPath = ""
@@ -182,9 +185,11 @@ Public Class frmClientRenew
 
         Catch sqlerror As SqlException
             MsgBox(sqlerror.Message, MsgBoxStyle.Exclamation, "FenbeNex Client Renew")
+            Me.Close()
             Exit Sub
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "FenbeNex Client Renew")
+            Me.Close()
             Exit Sub
         End Try
         Me.Close()

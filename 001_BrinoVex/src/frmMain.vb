@@ -81,6 +81,7 @@ Public Class frmMain
             g_dsRegFiles.ReadXml(g_sFileDataXML)
 
             Reg = pCls_Update.CreateFenbenexReg()
+            If Not IsNothing(Reg) Then Reg.Close()
             If pCls_Sql.SetSqlConn(g_sConnectionString) Then
 
                 sMacVersion = ""
@@ -89,7 +90,8 @@ Public Class frmMain
                 ds = pCls_Sql.GetDataSetwConn(Sql)
 
                 If IsNothing(ds) Then
-                    Me.Close()
+                    Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
+                    Return
                 End If
                 pCls_Sql.dataSetHead()
                 ' With no tables returned, the run stops with an error before reading any rows.
@@ -207,7 +209,7 @@ Public Class frmMain
         If e.ProgressPercentage = 0 Then
             Me.Hide()
             XtraMessageBox.Show(Me, "Successfully Renewed Client Updater", "FenbeNex Client Updater Renew", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            LaunchClientUpdater(g_sConnectionString, strRtnErrMsg)
+            If LaunchClientUpdater(g_sConnectionString, strRtnErrMsg) <> 0 Then XtraMessageBox.Show(Me, strRtnErrMsg, "FenbeNex Client Updater Renew", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             bwUpdate.CancelAsync()
 
         ElseIf e.ProgressPercentage = -1 Then

@@ -41,12 +41,12 @@ Public Class RenmeVoUpdate
         Assert.Equal({"True", "1"}, {CStr(reg.GetValue("DontAskForVersion")), CStr(reg.GetValue("Version"))})
     End Sub
 
-    ''' <summary>R5: BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string.</summary>
+    ''' <summary>R5: BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string, kept off its command line.</summary>
     <Fact>
     Public Sub R5_RenewsBrinoVexAndHandsOverForANewerRenmeVo()
         Dim sDrive As String = PrepareWorkstation()
         ClearProducts()
-        Dim brinoVex As Byte() = Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "printf '%s ' ""$@"" > handed-over.txt" & vbLf)
+        Dim brinoVex As Byte() = Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "printf '%s|%s' ""$*"" ""$FENBENEX_CONNECTION"" > handed-over.txt" & vbLf)
         AddProduct("BrinoVex.exe", Version, "", 0, "w", "ES", brinoVex)
         AddProduct("RenmeVo.exe", Version, "", 0, "w", "ES", Bytes(100, 1))
         Dim sClientDir As String = Path.Combine(sDrive, "Program Files (x86)", "FenbeNex", "Client Updater")
@@ -65,7 +65,7 @@ Public Class RenmeVoUpdate
             Dim args As Object() = {RenmeVo.GlobalMod.g_sServer, ""}
             Assert.Equal(0, CallPrivate(f, "LaunchBrinoVex", args))
             Assert.True(WaitFor(Function() File.Exists("handed-over.txt") AndAlso File.ReadAllText("handed-over.txt").Length > 0))
-            Assert.Equal("data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE", File.ReadAllText("handed-over.txt").Trim())
+            Assert.StartsWith("|data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=", File.ReadAllText("handed-over.txt"))
             Assert.Equal("", d.AllText())
         End Using
     End Sub

@@ -1,7 +1,7 @@
 ''' <summary>
-''' BrinoVex's start and the globals its classes share. RenmeVo's LaunchBrinoVex passes a
-''' connection string as the whole argument text, which starts frmMain; "-MS -R&lt;server&gt;" runs
-''' the silent renew instead.
+''' BrinoVex's start and the globals its classes share. A connection string as the whole argument
+''' text, or else in the FENBENEX_CONNECTION environment variable (as RenmeVo's LaunchBrinoVex
+''' hands it over), starts frmMain; "-MS -R&lt;server&gt;" runs the silent renew instead.
 ''' </summary>
 Module ModStartUp
     Public Enum UpdateMode
@@ -45,6 +45,7 @@ Module ModStartUp
             Call New clsSilentRenew().Run()
         Else
             g_sConnectionString = String.Join(" ", sArgs, 1, sArgs.Length - 1)
+            If g_sConnectionString = "" Then g_sConnectionString = Environment.GetEnvironmentVariable("FENBENEX_CONNECTION")
             DevExpress.Skins.SkinManager.EnableFormSkins()
             Application.EnableVisualStyles()
             Call New frmMain().ShowDialog()

@@ -582,7 +582,10 @@ Public Class frmMain
                 sRtnErrMsg = "LaunchBrinoVex:" & pUpd & " :Not found" & vbCrLf & "You may have to run fenbenex product updater to get this file into the database"
                 Return -1
             Else
-                Process.Start(pUpd, sParam)
+                ' The connection string goes to BrinoVex in its environment, not on its command line.
+                Dim psi As New ProcessStartInfo(pUpd) With {.UseShellExecute = False}
+                psi.Environment("FENBENEX_CONNECTION") = sParam
+                Process.Start(psi)
             End If
         Catch ex As Exception
             sRtnErrMsg = "LaunchBrinoVex:" & pUpd & ":" & ex.Message

@@ -582,7 +582,7 @@ Friend Class Cls_SQLControl
         pCls_Conn = New SqlConnection
     End Sub
 
-    Private Const FENBENEX_PASS = "<APP_ROLE_PASSWORD>"
+    Private ReadOnly FENBENEX_PASS As String = System.Configuration.ConfigurationManager.AppSettings("FenbeNexAppRolePass")
     Private Const FENBENEX_USER = "wisysapprole"
 
 End Class

@@ -28,7 +28,7 @@ Module GlobalMod
 
     ' FenbeNex login & password for connecting to SQL server. Provides entry even if FenbeNex database is not present.
     Public Const g_sFenbeNexUser As String = "wisysuser"
-    Public Const g_sFenbeNexPass As String = "<password>"
+    Public ReadOnly g_sFenbeNexPass As String = System.Configuration.ConfigurationManager.AppSettings("FenbeNexPass")
 
     'Initialize the storage datasets as they are being used in the Sql procedures
     Public dsRegisterDLL As New DataSet

@@ -107,7 +107,7 @@ Module Start
             If g_sServer = "" Then Exit Sub
 
             g_sUser = "wisysuser"
-            g_sPass = "YOUR_DB_PASSWORD"
+            g_sPass = g_sFenbeNexPass
 
             If UpdaterMode = UpdateMode.Silent Then
                 SilentUpdater = New clsSilent

@@ -15,8 +15,8 @@ Public Class frmMain
     Const __DB_MSLLOCK As String = "FenbeNex"
     Const __DB_MASTER As String = "Master"
     Const _LOCKSDB_USER As String = "wisysuser"
-    Const _LOCKSDB_PASS As String = "<password>"
-    Const FENBENEX_PASS As String = "<password>"           'Do not Change this
+    ReadOnly _LOCKSDB_PASS As String = System.Configuration.ConfigurationManager.AppSettings("FenbeNexPass")
+    ReadOnly FENBENEX_PASS As String = System.Configuration.ConfigurationManager.AppSettings("FenbeNexAppRolePass")           'Do not Change this
     Const FENBENEX_USER As String = "wisysapprole"         'Do not Change this
 #End Region
 
@@ -577,7 +577,7 @@ Public Class frmMain
             Else
                 pUpd = g_sWinDrive & "Program Files\FenbeNex\Client Updater\BrinoVex.exe"
             End If
-            sParam = "data source=" & sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE"
+            sParam = "data source=" & sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=" & _LOCKSDB_PASS & ";POOLING=FALSE"
             If Not File.Exists(pUpd) Then
                 sRtnErrMsg = "LaunchBrinoVex:" & pUpd & " :Not found" & vbCrLf & "You may have to run fenbenex product updater to get this file into the database"
                 Return -1

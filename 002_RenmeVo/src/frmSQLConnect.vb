@@ -53,7 +53,7 @@ Public Class frmSQLConnect
         End If
 
         Try
-            cn = New SqlConnection("data source = " & cmbServers.Text & ";initial catalog=" & g_sMSLLOCKDB & ";user=wisysuser;password=YOUR_PASSWORD")
+            cn = New SqlConnection("data source = " & cmbServers.Text & ";initial catalog=" & g_sMSLLOCKDB & ";user=wisysuser;password=" & g_sFenbeNexPass)
             cn.Open()
             g_sServer = cmbServers.Text
 

@@ -50,7 +50,7 @@ Public Class frmSilent
                 g_sMacVersion = "Prog"
             End If
 
-            bConn = SetSqlConnwDB(g_sServer, "MSLLOCKDB", "wisysuser", "<password>", False, sConnection, sError)
+            bConn = SetSqlConnwDB(g_sServer, "MSLLOCKDB", "wisysuser", g_sFenbeNexPass, False, sConnection, sError)
             If bConn = False Then
                 ' Progress -1 marks a failure, with the message as UserState. Progress 1 marks
                 ' success, with the file count as UserState.

@@ -6,7 +6,7 @@
 Public Class RenmeVoUpdate
     Private Shared ReadOnly Version As New Date(2026, 3, 1, 9, 30, 0)
 
-    ''' <summary>R4: the ES client is found from its registry keys; with two clients the version window asks once.</summary>
+    ''' <summary>R4: the ES client is found from its registry keys; with two clients the version window asks once; the choice is kept in SOFTWARE\FenbeNex, made on a first run.</summary>
     <Fact>
     Public Sub R4_FindsTheErpClientAndAsksForTheVersionOnce()
         Dim sDrive As String = PrepareWorkstation()
@@ -39,6 +39,13 @@ Public Class RenmeVoUpdate
         End Using
         Dim reg = lm.OpenSubKey("SOFTWARE\FenbeNex")
         Assert.Equal({"True", "1"}, {CStr(reg.GetValue("DontAskForVersion")), CStr(reg.GetValue("Version"))})
+
+        ' On a first run LoadFiles makes the key and keeps the chosen version in it.
+        lm.DeleteSubKeyTree("SOFTWARE\FenbeNex")
+        Using f As New RenmeVo.frmMain()
+            f.CreateFenbenexReg().SetValue("ClientUpdaterVer", "Progression")
+        End Using
+        Assert.Equal("Progression", lm.OpenSubKey("SOFTWARE\FenbeNex").GetValue("ClientUpdaterVer"))
     End Sub
 
     ''' <summary>R5: BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string, kept off its command line.</summary>

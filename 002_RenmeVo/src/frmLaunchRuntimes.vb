@@ -58,7 +58,8 @@ Public Class frmLaunchRuntimes
             vOk = False
 
         Catch ex As Exception
-
+            MsgBox("GetAttachment:" & ex.Message & vbCrLf & sSQL, MsgBoxStyle.OkOnly)
+            vOk = False
         End Try
 
 
@@ -84,6 +85,12 @@ Public Class frmLaunchRuntimes
                 sSQL = "select attachment from wsproductupdater where itemcode = '" & Row.Item("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & Row.Item("filetype").ToString.Trim.Replace("'", "''") & "')"
 
                 bytes = GetAttachment(sSQL, vOk)
+                If Not vOk Then
+                    ' GetAttachment has shown the error: nothing is written or run, the window closes.
+                    UpdateFiles = False
+                    bwUpdate.ReportProgress(2000)
+                    Exit Function
+                End If
 
                 '.TargetDir
                 sTargetDir = Row.Item("targetdir").ToString.Trim

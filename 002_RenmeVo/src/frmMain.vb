@@ -613,12 +613,12 @@ Public Class frmMain
             reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
             If IsNothing(reg) Then
                 reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-                reg.CreateSubKey(__DB_MSLLOCK)
+                reg = reg.CreateSubKey(__DB_MSLLOCK)
                 'FenbeNex
             End If
         Catch ex As Exception
-            reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-            reg.CreateSubKey(__DB_MSLLOCK)            'FenbeNex
+            ' No write access: the key read-only, Nothing when it is missing.
+            reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex")
         End Try
         Return reg
     End Function

@@ -255,8 +255,9 @@ Public Class RenmeVoRules
         Dim p As Process = Process.Start(Path.Combine(sDrive, sName), "120")
         AddProduct(sName & ".exe", V, "Acme", 0, "w", "ES", Bytes(10, 1))
         AddProduct("setup.exe", V, "Runtimes", 0, "r", "ES", Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "echo ran > runtime-ran.txt" & vbLf))
+        AddProduct("go", V, "", 0, "w", "ES", Bytes(5, 3)) ' a name shorter than an extension
         Dim served As New InteropServed()
-        Assert.Equal(1, ListFiles("Exact"))
+        Assert.Equal(2, ListFiles("Exact"))
         Try
             Using d As New Dialogs(), f As New RenmeVo.frmMain()
                 d.Handlers("frmRunningPrograms") = Sub(frm) DirectCast(frm, RenmeVo.frmRunningPrograms).btShutDown.PerformClick()
@@ -268,7 +269,7 @@ Public Class RenmeVoRules
                 Assert.Contains("There are runtime files that need to be updated prior to install.", d.Texts)
             End Using
             Assert.Equal(Bytes(10, 1), File.ReadAllBytes(Path.Combine("Exact", "Acme", sName & ".exe")))
-            Assert.Equal({"PES" & sName & ".exew=" & Inv(V), "PESsetup.exer=" & Inv(V)}, History())
+            Assert.Equal({"PES" & sName & ".exew=" & Inv(V), "PESgow=" & Inv(V), "PESsetup.exer=" & Inv(V)}, History())
         Finally
             If Not p.HasExited Then p.Kill()
             served.Dispose()

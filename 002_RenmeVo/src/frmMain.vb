@@ -117,7 +117,7 @@ Public Class frmMain
 
         Dim runnings As Process()
         For Each row As DataRow In dsCreateFiles.Tables(0).Rows
-            If Mid(row("item").ToString.Trim, Len(row("item").ToString.Trim) - 2, 3).ToUpper = "EXE" Then
+            If row("item").ToString.Trim.ToUpper.EndsWith(".EXE") Then
                 runnings = Process.GetProcessesByName(Mid(row("item").ToString.Trim, 1, Len(row("item").ToString.Trim) - 4))
                 If runnings.Length > 0 Then
                     Dim frmR As New frmRunningPrograms

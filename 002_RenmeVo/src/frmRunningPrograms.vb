@@ -21,9 +21,9 @@ Public Class frmRunningPrograms
         BuildProgramTable()
 
         For Each drRow As DataRow In dsFiles.Tables(0).Rows
-            ' Compares the last three characters of the item, so "Setup.exe" gives "EXE" in any
-            ' case.
-            If Mid(drRow("item").ToString.Trim, Len(drRow("item").ToString.Trim) - 2, 3).ToUpper = "EXE" Then
+            ' Takes the items that end in ".exe" in any case, such as "Setup.EXE"; shorter names
+            ' are no programs.
+            If drRow("item").ToString.Trim.ToUpper.EndsWith(".EXE") Then
                 Dim aProcess() As Process
                 ' Drops the last four characters, because process names carry no extension:
                 ' "Setup.exe" becomes "Setup".

@@ -185,8 +185,8 @@ Partial Class frmClientUpdater
         Me.CancelButton = Me.btClose
         Me.ClientSize = New System.Drawing.Size(840, 429)
         Me.ControlBox = False
-        Me.Controls.Add(Me.Pan_Bot)
         Me.Controls.Add(Me.lvFiles)
+        Me.Controls.Add(Me.Pan_Bot)
         Me.Controls.Add(Me.lblUpdater)
         Me.Controls.Add(Me.TextBox1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow

@@ -359,9 +359,9 @@ Public Class frmClientUpdater
             iStep = 50
             pCls_Sql.dataSetHead()
             iStep = 51
-            ' When no result table comes back, loading stops before the list, the count or the
-            ' form are set up.
-            If dsUpdate.Tables.Count = 0 Then
+            ' When no data set or no result table comes back, loading stops before the list, the
+            ' count or the form are set up.
+            If IsNothing(dsUpdate) OrElse dsUpdate.Tables.Count = 0 Then
                 MsgBox("Error finding table:wsProductUpdater", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
@@ -421,6 +421,8 @@ Public Class frmClientUpdater
             MsgBox("Load Error: " & iStep & "::" & exp.Message, MsgBoxStyle.Exclamation, "FenbeNex Client Updater")
 
             Application.Exit()
+        Finally
+            If Not IsNothing(pDB_Writer) Then pDB_Writer.Close()
         End Try
     End Sub
 

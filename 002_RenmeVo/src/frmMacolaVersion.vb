@@ -52,8 +52,9 @@ Public Class frmMacolaVersion
         End If
 
         Dim oReg As RegistryKey
-        oReg = Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
+        oReg = Registry.LocalMachine.CreateSubKey("SOFTWARE\FenbeNex")
         oReg.SetValue("DontAskForVersion", chkDontAsk.Checked.ToString)
+        oReg.Close()
 
         ' Boolean.ToString gives "True" or "False", the strings LoadVersions compares.
         sVersionDontAsk = chkDontAsk.Checked.ToString

@@ -347,6 +347,7 @@ Public Class frmMain
             InitializeStorageDatasets()
 
             pReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
+            If Not IsNothing(pReg) Then pReg.Close()
 
             iLoop = 0
             For Each pRows In dsCreateFiles.Tables(0).Rows
@@ -563,7 +564,8 @@ Public Class frmMain
                 End If
             End If
         Catch ex As Exception
-
+            XtraMessageBox.Show("Error: " & ex.Message, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return 1
         End Try
 
     End Function
@@ -976,7 +978,8 @@ Public Class frmMain
                     Dim frmC As New frmConnect
                     frmC.LoadConnection(g_sMacVersion, g_sServer, g_sUser, g_sPass)
                     If g_sServer = "" Then
-                        Me.Close()
+                        ' LoadFiles runs on bwCheckFiles' worker thread; the window is closed on its own thread.
+                        Me.Invoke(New MethodInvoker(AddressOf Me.Close))
                         Exit Function
                     Else
                         If g_sMacVersion = "ES" Then
@@ -1091,7 +1094,6 @@ Public Class frmMain
                     With pDB_Writer
                         .WriteLine("LaunchClientUpdater: " & g_sServer)
                         .Flush()
-                        .Close()
                     End With
                 End If
                 If Not LaunchBrinoVex(g_sServer, pStr_RtnError) = 0 Then
@@ -1195,6 +1197,8 @@ Public Class frmMain
         Catch ex As Exception
             XtraMessageBox.Show("Load Error: " & CStr(pInt_FunctionPoint) & ": " & ex.Message, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Application.Exit()
+        Finally
+            If m_bDebug Then pDB_Writer.Close()
         End Try
     End Function
 
@@ -1465,7 +1469,7 @@ Public Class frmMain
 
     Private Sub bwUpdate_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bwUpdate.DoWork
         Try
-            UpdateClient(False, False)
+            UpdateClient(m_bValidateGac, m_bDeskTopNoPrompt)
         Catch ex As Exception
             XtraMessageBox.Show("Error: " & ex.Message, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -10,7 +10,7 @@ Public Class frmSQLConnect
         ' Try to get the ServerName key fromt he registry
         Dim objRegKey As Microsoft.Win32.RegistryKey
         Dim sPassword As String = ""
-        Dim sServer As String = ""
+        Dim sServer As String = Nothing
 
 
         Try
@@ -20,8 +20,9 @@ Public Class frmSQLConnect
                 sPassword = objRegKey.GetValue("UpdaterPass")
             Catch ex As Exception
                 objRegKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-                objRegKey.CreateSubKey("FenbeNex")
+                objRegKey.CreateSubKey("FenbeNex").Close()
             End Try
+            objRegKey.Close()
 
             cmbServers.Properties.Items.Clear()
             If Not sServer Is Nothing Then
@@ -60,6 +61,7 @@ Public Class frmSQLConnect
             Dim objRegKey As Microsoft.Win32.RegistryKey
             objRegKey = Registry.LocalMachine.OpenSubKey("Software\FenbeNex", True)
             objRegKey.SetValue("UpdaterServer", g_sServer)
+            objRegKey.Close()
 
             SaveStartupServer(g_sServer)
 

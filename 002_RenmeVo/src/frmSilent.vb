@@ -61,8 +61,9 @@ Public Class frmSilent
             sSql = BuildSqlString(g_sMacVersion, "<> '" & "RenmeVo.exe" & "'")
 
             dSet = GetDataSetwConn(sSql)
-            ' When no tables come back, the check ends with no report, so the window stays open.
+            ' When no tables come back, the check ends and reports the failure.
             If dSet.Tables.Count = 0 Then
+                bwUpdate.ReportProgress(-1, "Error finding table: wsProductUpdater")
                 Exit Sub
             End If
 

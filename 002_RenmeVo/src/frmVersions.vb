@@ -43,8 +43,9 @@ Public Class frmVersions
     End Function
 
     Private Sub btOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btOK.Click
-        ' The returned value is the row text, "ES" or "Progression".
-        sVersion = lvVersions.FocusedItem.Text
+        ' The returned value is the row text, "ES" or "Progression": the row last clicked, else the
+        ' row that LoadVersions selected (selecting in code focuses no row).
+        sVersion = If(lvVersions.FocusedItem, lvVersions.SelectedItems(0)).Text
         Me.Close()
     End Sub
 

@@ -6,7 +6,7 @@
 Public Class RenmeVoUpdate
     Private Shared ReadOnly Version As New Date(2026, 3, 1, 9, 30, 0)
 
-    ''' <summary>R4: the ES client is found from its registry keys; with two clients the version window asks once.</summary>
+    ''' <summary>R4: the ES client is found from its registry keys; with two clients the version window asks once; the choice is kept in SOFTWARE\FenbeNex, made on a first run.</summary>
     <Fact>
     Public Sub R4_FindsTheErpClientAndAsksForTheVersionOnce()
         Dim sDrive As String = PrepareWorkstation()
@@ -39,14 +39,21 @@ Public Class RenmeVoUpdate
         End Using
         Dim reg = lm.OpenSubKey("SOFTWARE\FenbeNex")
         Assert.Equal({"True", "1"}, {CStr(reg.GetValue("DontAskForVersion")), CStr(reg.GetValue("Version"))})
+
+        ' On a first run LoadFiles makes the key and keeps the chosen version in it.
+        lm.DeleteSubKeyTree("SOFTWARE\FenbeNex")
+        Using f As New RenmeVo.frmMain()
+            f.CreateFenbenexReg().SetValue("ClientUpdaterVer", "Progression")
+        End Using
+        Assert.Equal("Progression", lm.OpenSubKey("SOFTWARE\FenbeNex").GetValue("ClientUpdaterVer"))
     End Sub
 
-    ''' <summary>R5: BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string.</summary>
+    ''' <summary>R5: BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string, kept off its command line.</summary>
     <Fact>
     Public Sub R5_RenewsBrinoVexAndHandsOverForANewerRenmeVo()
         Dim sDrive As String = PrepareWorkstation()
         ClearProducts()
-        Dim brinoVex As Byte() = Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "printf '%s ' ""$@"" > handed-over.txt" & vbLf)
+        Dim brinoVex As Byte() = Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "printf '%s|%s' ""$*"" ""$FENBENEX_CONNECTION"" > handed-over.txt" & vbLf)
         AddProduct("BrinoVex.exe", Version, "", 0, "w", "ES", brinoVex)
         AddProduct("RenmeVo.exe", Version, "", 0, "w", "ES", Bytes(100, 1))
         Dim sClientDir As String = Path.Combine(sDrive, "Program Files (x86)", "FenbeNex", "Client Updater")
@@ -65,7 +72,7 @@ Public Class RenmeVoUpdate
             Dim args As Object() = {RenmeVo.GlobalMod.g_sServer, ""}
             Assert.Equal(0, CallPrivate(f, "LaunchBrinoVex", args))
             Assert.True(WaitFor(Function() File.Exists("handed-over.txt") AndAlso File.ReadAllText("handed-over.txt").Length > 0))
-            Assert.Equal("data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE", File.ReadAllText("handed-over.txt").Trim())
+            Assert.StartsWith("|data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=", File.ReadAllText("handed-over.txt"))
             Assert.Equal("", d.AllText())
         End Using
     End Sub

@@ -15,8 +15,8 @@ Public Class frmMain
     Const __DB_MSLLOCK As String = "FenbeNex"
     Const __DB_MASTER As String = "Master"
     Const _LOCKSDB_USER As String = "wisysuser"
-    Const _LOCKSDB_PASS As String = "<password>"
-    Const FENBENEX_PASS As String = "<password>"           'Do not Change this
+    ReadOnly _LOCKSDB_PASS As String = System.Configuration.ConfigurationManager.AppSettings("FenbeNexPass")
+    ReadOnly FENBENEX_PASS As String = System.Configuration.ConfigurationManager.AppSettings("FenbeNexAppRolePass")           'Do not Change this
     Const FENBENEX_USER As String = "wisysapprole"         'Do not Change this
 #End Region
 
@@ -117,7 +117,7 @@ Public Class frmMain
 
         Dim runnings As Process()
         For Each row As DataRow In dsCreateFiles.Tables(0).Rows
-            If Mid(row("item").ToString.Trim, Len(row("item").ToString.Trim) - 2, 3).ToUpper = "EXE" Then
+            If row("item").ToString.Trim.ToUpper.EndsWith(".EXE") Then
                 runnings = Process.GetProcessesByName(Mid(row("item").ToString.Trim, 1, Len(row("item").ToString.Trim) - 4))
                 If runnings.Length > 0 Then
                     Dim frmR As New frmRunningPrograms
@@ -347,6 +347,7 @@ Public Class frmMain
             InitializeStorageDatasets()
 
             pReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
+            If Not IsNothing(pReg) Then pReg.Close()
 
             iLoop = 0
             For Each pRows In dsCreateFiles.Tables(0).Rows
@@ -563,7 +564,8 @@ Public Class frmMain
                 End If
             End If
         Catch ex As Exception
-
+            XtraMessageBox.Show("Error: " & ex.Message, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return 1
         End Try
 
     End Function
@@ -577,12 +579,15 @@ Public Class frmMain
             Else
                 pUpd = g_sWinDrive & "Program Files\FenbeNex\Client Updater\BrinoVex.exe"
             End If
-            sParam = "data source=" & sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE"
+            sParam = "data source=" & sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=" & _LOCKSDB_PASS & ";POOLING=FALSE"
             If Not File.Exists(pUpd) Then
                 sRtnErrMsg = "LaunchBrinoVex:" & pUpd & " :Not found" & vbCrLf & "You may have to run fenbenex product updater to get this file into the database"
                 Return -1
             Else
-                Process.Start(pUpd, sParam)
+                ' The connection string goes to BrinoVex in its environment, not on its command line.
+                Dim psi As New ProcessStartInfo(pUpd) With {.UseShellExecute = False}
+                psi.Environment("FENBENEX_CONNECTION") = sParam
+                Process.Start(psi)
             End If
         Catch ex As Exception
             sRtnErrMsg = "LaunchBrinoVex:" & pUpd & ":" & ex.Message
@@ -610,12 +615,12 @@ Public Class frmMain
             reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
             If IsNothing(reg) Then
                 reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-                reg.CreateSubKey(__DB_MSLLOCK)
+                reg = reg.CreateSubKey(__DB_MSLLOCK)
                 'FenbeNex
             End If
         Catch ex As Exception
-            reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-            reg.CreateSubKey(__DB_MSLLOCK)            'FenbeNex
+            ' No write access: the key read-only, Nothing when it is missing.
+            reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex")
         End Try
         Return reg
     End Function
@@ -973,7 +978,8 @@ Public Class frmMain
                     Dim frmC As New frmConnect
                     frmC.LoadConnection(g_sMacVersion, g_sServer, g_sUser, g_sPass)
                     If g_sServer = "" Then
-                        Me.Close()
+                        ' LoadFiles runs on bwCheckFiles' worker thread; the window is closed on its own thread.
+                        Me.Invoke(New MethodInvoker(AddressOf Me.Close))
                         Exit Function
                     Else
                         If g_sMacVersion = "ES" Then
@@ -1088,7 +1094,6 @@ Public Class frmMain
                     With pDB_Writer
                         .WriteLine("LaunchClientUpdater: " & g_sServer)
                         .Flush()
-                        .Close()
                     End With
                 End If
                 If Not LaunchBrinoVex(g_sServer, pStr_RtnError) = 0 Then
@@ -1192,6 +1197,8 @@ Public Class frmMain
         Catch ex As Exception
             XtraMessageBox.Show("Load Error: " & CStr(pInt_FunctionPoint) & ": " & ex.Message, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Application.Exit()
+        Finally
+            If m_bDebug Then pDB_Writer.Close()
         End Try
     End Function
 
@@ -1462,7 +1469,7 @@ Public Class frmMain
 
     Private Sub bwUpdate_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bwUpdate.DoWork
         Try
-            UpdateClient(False, False)
+            UpdateClient(m_bValidateGac, m_bDeskTopNoPrompt)
         Catch ex As Exception
             XtraMessageBox.Show("Error: " & ex.Message, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

@@ -50,7 +50,7 @@ Public Class frmSilent
                 g_sMacVersion = "Prog"
             End If
 
-            bConn = SetSqlConnwDB(g_sServer, "MSLLOCKDB", "wisysuser", "<password>", False, sConnection, sError)
+            bConn = SetSqlConnwDB(g_sServer, "MSLLOCKDB", "wisysuser", g_sFenbeNexPass, False, sConnection, sError)
             If bConn = False Then
                 ' Progress -1 marks a failure, with the message as UserState. Progress 1 marks
                 ' success, with the file count as UserState.
@@ -61,8 +61,9 @@ Public Class frmSilent
             sSql = BuildSqlString(g_sMacVersion, "<> '" & "RenmeVo.exe" & "'")
 
             dSet = GetDataSetwConn(sSql)
-            ' When no tables come back, the check ends with no report, so the window stays open.
+            ' When no tables come back, the check ends and reports the failure.
             If dSet.Tables.Count = 0 Then
+                bwUpdate.ReportProgress(-1, "Error finding table: wsProductUpdater")
                 Exit Sub
             End If
 

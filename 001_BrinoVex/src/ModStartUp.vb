@@ -41,7 +41,7 @@ Module ModStartUp
         g_is64Bit = Get64Bit()
 
         If g_UpdaterMode = UpdateMode.Silent Then
-            g_sConnectionString = "data source=" & g_sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=<password>;POOLING=FALSE"
+            g_sConnectionString = "data source=" & g_sServer & ";initial catalog=FenbeNex;User Id=wisysuser;Password=" & System.Configuration.ConfigurationManager.AppSettings("FenbeNexPass") & ";POOLING=FALSE"
             Call New clsSilentRenew().Run()
         Else
             g_sConnectionString = String.Join(" ", sArgs, 1, sArgs.Length - 1)

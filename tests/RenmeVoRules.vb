@@ -245,6 +245,26 @@ Public Class RenmeVoRules
         Assert.Equal("-1||The file [nowhere.exe] does not exist.", Read("nowhere.exe"))
     End Sub
 
+    ''' <summary>The older window's classes: the product key made on first run, and a null attachment is no download.</summary>
+    <Fact>
+    Public Sub ClientUpdaterClasses_MakeTheProductKeyAndRefuseANullAttachment()
+        PrepareWorkstation()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\FenbeNex")
+        Using key = New RenmeVo.Cls_Update().CreateFenbenexReg()
+            Assert.Equal("HKEY_LOCAL_MACHINE\SOFTWARE\FenbeNex", key.Name, ignoreCase:=True)
+        End Using
+        ClearProducts()
+        Sqlite("insert into wsProductUpdater(itemcode, register, filetype, release) values('null.dll', 0, 'w', 'ES')")
+        Dim sql As New RenmeVo.Cls_SQLControl()
+        Assert.True(sql.SetSqlConnwDB(Server, "FenbeNex", "wisysuser", "x", False, ""))
+        Dim bOk As Boolean
+        Using d As New Dialogs()
+            sql.GetAttachment("select attachment from wsproductupdater where itemcode = 'null.dll'", bOk)
+            Assert.StartsWith("GetAttachment:", d.AllText())
+        End Using
+        Assert.False(bOk)
+    End Sub
+
     ''' <summary>R7: a running program to update is closed first (frmRunningPrograms), and the runtimes are installed before the files.</summary>
     <Fact>
     Public Sub UpdateClick_ClosesRunningProgramsAndInstallsRuntimesFirst()

@@ -24,7 +24,7 @@ Friend Class Cls_SQLControl
 
         Dim pCls_DAdapter As New SqlDataAdapter()
         Dim pDSet As New DataSet
-        Dim pCls_Conn1 As SqlConnection
+        Dim pCls_Conn1 As SqlConnection = Nothing
         Try
             If vWinAuth Then
                 pCls_Conn1 = New SqlConnection("data source=" & vServer & _
@@ -49,7 +49,6 @@ Friend Class Cls_SQLControl
             pCls_DAdapter.SelectCommand = pCls_Cmd
             pCls_DAdapter.Fill(pDSet)
 
-            If pCls_Conn1.State = ConnectionState.Open Then pCls_Conn1.Close()
         Catch exp As SqlException
             If UCase(Mid(exp.Message, 1, 12)) = "LOGIN FAILED" Then
             Else
@@ -58,6 +57,7 @@ Friend Class Cls_SQLControl
         Catch exc As Exception
             MsgBox(exc.Message)
         Finally
+            If Not IsNothing(pCls_Conn1) AndAlso pCls_Conn1.State = ConnectionState.Open Then pCls_Conn1.Close()
         End Try
         Return pDSet
 
@@ -169,7 +169,8 @@ Friend Class Cls_SQLControl
             MsgBox("GetAttachment:" & exp.Message & vbCrLf & sSQL & vbCrLf & Err.Number)
             vOk = False
         Catch exc As Exception
-
+            MsgBox("GetAttachment:" & exc.Message & vbCrLf & sSQL & vbCrLf & Err.Number)
+            vOk = False
         End Try
 
         ' return value - wind up trash if not ok
@@ -473,6 +474,7 @@ Friend Class Cls_SQLControl
                     RaiseEvent ProcessingFile(dr("itemcode"), iCountKeeper, "Item Not Selected")
                 End If
             Next
+            If Not IsNothing(vReg) Then vReg.Close()
 
         Catch exp As SqlException
             MsgBox(exp.Message, MsgBoxStyle.Exclamation, "FenbeNex Client Updater")
@@ -543,6 +545,7 @@ Friend Class Cls_SQLControl
                 vBReg.Close()
                 vpReg.Close()
                 vReg.Close()
+                UpdateCurrBatch = True
             End If
         Catch exc As Exception
             MsgBox("UpdateCurrBatch error:" & exc.Message)

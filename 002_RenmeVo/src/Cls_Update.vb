@@ -48,6 +48,7 @@ Class Cls_Update
                 Return False
             Else
                 vESServer = vReg.GetValue(CEXACTSERVER)
+                vReg.Close()
                 If IsNothing(vESServer) Then
                 Else
                     ' Trim runs first so trailing spaces don't turn into backslashes; e.g. "HOST
@@ -58,6 +59,7 @@ Class Cls_Update
 
             vReg = Registry.LocalMachine.OpenSubKey(CEXACTINFO & CEXACTPATHS)
             vESPath = vReg.GetValue(CEXACTROOT)
+            vReg.Close()
             If Not IsNothing(vESPath) Then
                 vESDrive = Mid(vESPath, 1, 3)
             End If
@@ -100,6 +102,7 @@ Class Cls_Update
 
             ' A missing Path value throws here and ends up as False in the Catch.
             vProgPath = vReg.GetValue(CPROGPATH).ToString
+            vReg.Close()
             vProgDrive = Mid(vProgPath, 1, 3)
 
             'open the macsql.cfg file
@@ -111,9 +114,10 @@ Class Cls_Update
             ' case-insensitively, but the value is cut from the original text.
             S = InStr(1, vTemp, CPROGLANG, CompareMethod.Binary)
             S = InStr(S + 1, UCase(vTemp), "SERVER=", CompareMethod.Binary)
-            E = InStr(S + 1, vTemp, vbCr, CompareMethod.Binary)
-            ' The 7 skips the "SERVER=" text itself; e.g. "SERVER=SQL01" then a carriage return
-            ' gives "SQL01".
+            E = InStr(S + 1, Replace(vTemp, vbLf, vbCr), vbCr, CompareMethod.Binary)
+            If E = 0 Then E = Len(vTemp) + 1
+            ' The 7 skips the "SERVER=" text itself; e.g. "SERVER=SQL01" then a line end (CR or
+            ' LF) or the end of the file gives "SQL01".
             vProgServer = Mid(vTemp, S + 7, E - S - 7)
 
             If Not IsNothing(vProgServer) And Not IsNothing(vProgPath) And Not IsNothing(vProgDrive) Then
@@ -142,13 +146,13 @@ Class Cls_Update
             If IsNothing(vReg) Then
                 RootKey = Registry.LocalMachine
                 vReg = RootKey.OpenSubKey("SOFTWARE", True)
-                vReg.CreateSubKey("FenbeNex")
+                vReg = vReg.CreateSubKey("FenbeNex")
             End If
 
         Catch ex As Exception
+            ' Without the rights to write it, the key is only read (Nothing when it is absent).
             RootKey = Registry.LocalMachine
-            vReg = RootKey.OpenSubKey("SOFTWARE", True)
-            vReg.CreateSubKey("FenbeNex")
+            vReg = RootKey.OpenSubKey("SOFTWARE\FenbeNex", False)
         End Try
 
         Return vReg
@@ -166,10 +170,11 @@ Class Cls_Update
         Try
 
             ' sTargetDir is the full file path; FileMode.Create overwrites an existing file.
-            Dim mStream As New System.IO.FileStream(sTargetDir, IO.FileMode.Create, IO.FileAccess.Write)
-            mStream.Write(sAttachment, 0, sAttachment.Length)
-            mStream.Flush()
-            mStream.Close()
+            Using mStream As New System.IO.FileStream(sTargetDir, IO.FileMode.Create, IO.FileAccess.Write)
+                mStream.Write(sAttachment, 0, sAttachment.Length)
+                mStream.Flush()
+                mStream.Close()
+            End Using
 
         Catch ex As Exception
             MsgBox("Create file error " & ex.Message)
@@ -189,10 +194,11 @@ Class Cls_Update
         vMsg = ""
         Try
 
-            Dim mStream As New System.IO.FileStream(sTargetDir, IO.FileMode.Create, IO.FileAccess.Write)
-            mStream.Write(sAttachment, 0, sAttachment.Length)
-            mStream.Flush()
-            mStream.Close()
+            Using mStream As New System.IO.FileStream(sTargetDir, IO.FileMode.Create, IO.FileAccess.Write)
+                mStream.Write(sAttachment, 0, sAttachment.Length)
+                mStream.Flush()
+                mStream.Close()
+            End Using
 
         Catch ex As Exception
             If Err.Number = 57 Then

@@ -152,7 +152,7 @@ Public Class RenmeVoRules
         Assert.Equal(sX86 & "|Arguments=-x", Lines("e.lnk"))
     End Sub
 
-    ''' <summary>On a 32-bit workstation (Start.Main's 32-bit keys): no ES client key, no Paths key, no updater server.</summary>
+    ''' <summary>On a 32-bit workstation (Start.Main's 32-bit keys): no ES client key, no Paths key, no updater server, no FenbeNex key.</summary>
     <Fact>
     Public Sub GetESInfo_FailsOnAMissingKeyOrServer()
         PrepareWorkstation()
@@ -168,6 +168,10 @@ Public Class RenmeVoRules
         Assert.False(RenmeVo.GlobalMod.GetESInfo(sServer, sPath, sDrive, sErr))
         Assert.Contains("NullReferenceException", sErr)
         lm.CreateSubKey(RenmeVo.GlobalMod.CEXACTINFOLM & "Paths").SetValue("Root", "C:\Exact")
+        sErr = ""
+        Assert.False(RenmeVo.GlobalMod.GetESInfo(sServer, sPath, sDrive, sErr))
+        Assert.Equal("Server: [] Path: [C:\Exact] Drive: [C:\]", sErr)
+        lm.DeleteSubKeyTree("SOFTWARE\FenbeNex")
         sErr = ""
         Assert.False(RenmeVo.GlobalMod.GetESInfo(sServer, sPath, sDrive, sErr))
         Assert.Equal("Server: [] Path: [C:\Exact] Drive: [C:\]", sErr)
@@ -243,6 +247,14 @@ Public Class RenmeVoRules
         Assert.Equal("0|" & New Date(2026, 12, 15, 12, 0, 0).ToString() & "|", Read(BuiltExe("BrinoVex")))
         Assert.StartsWith("-1||", Read(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Fenbenex.AllSystem.v4.1.dll")))
         Assert.Equal("-1||The file [nowhere.exe] does not exist.", Read("nowhere.exe"))
+        ' A day-first workstation reads the same month-first version.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Assert.Equal("0|" & New Date(2026, 12, 15, 12, 0, 0).ToString() & "|", Read(BuiltExe("BrinoVex")))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     ''' <summary>The older window's classes: the product key made on first run, and a null attachment is no download.</summary>

@@ -179,6 +179,8 @@ Module GlobalMod
                 CreateFile = False
                 Exit Function
             End If
+        Finally
+            If Not IsNothing(mst) Then mst.Close()
         End Try
         CreateFile = True
     End Function
@@ -580,7 +582,8 @@ Module GlobalMod
                             ' The version resource can only be read from a file on disk, so the
                             ' attachment is written to a temporary exe and deleted after reading.
                             bCreateTempFile = pCls_Update.CreateFile(sTempFile, pAttachment)
-                            iResult = GetGenericFileVersion(sTempFile, p_sRtnVersion, sDBVersion)
+                            iResult = GetGenericFileVersion(sTempFile, p_sRtnVersion, p_sRtnErrorMessage)
+                            GetClientRenewDatabaseVersion = iResult
 
                             ' Delete the temp file
                             My.Computer.FileSystem.DeleteFile(sTempFile)
@@ -619,9 +622,9 @@ Module GlobalMod
                 ' when the major part is one digit and the other parts have four digits; a shorter
                 ' part makes Substring throw, and the method returns -1.
                 sProcessing = sArray(1).Substring(0, 2) & "/" & sArray(1).Substring(2, 2) & "/" & sArray(0) & " " & sArray(2).Substring(0, 2) & ":" & sArray(2).Substring(2, 2) & ":00"
-                ' The string is month first and is parsed with the current culture, so the stored
-                ' result depends on the workstation's date settings.
-                p_sRtnVersion = DateTime.Parse(sProcessing).ToString
+                ' The string is month first, so it is parsed with the invariant culture, which is
+                ' month first too; the result is written in the workstation's date settings.
+                p_sRtnVersion = DateTime.Parse(sProcessing, Globalization.CultureInfo.InvariantCulture).ToString
             Else
                 'The file was not found
                 Throw New Exception("The file [" & p_sFile & "] does not exist.")
@@ -700,6 +703,7 @@ Module GlobalMod
                 hkSub.Close()
                 hklm.Close()
                 hkMainCurVer.Close()
+                UpdateCurrBatch = True
             End If
 
         Catch ex As Exception
@@ -876,23 +880,23 @@ Module GlobalMod
     Function GetServerFromFenbenexRegistry() As String
 
         Dim hklm As Microsoft.Win32.RegistryKey = Nothing
-        Dim sServerName As String = String.Empty
+        Dim sServerName As String = Nothing
         Dim hkSoftware As Microsoft.Win32.RegistryKey
 
         Try
 
             ' This is the case for windows 7
             Try
-                ' The key is opened writable, which needs rights to HKLM.
-                hklm = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
+                ' The key is only read, so it is opened read-only, which needs no rights to HKLM.
+                hklm = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", False)
             Catch ex As Exception
                 hklm = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
                 hkSoftware = hklm.CreateSubKey("FenbeNex")
             End Try
 
             Try
-                ' Returns String.Empty when the key cannot be opened and Nothing when the
-                ' UpdaterServer value is absent. Callers must handle both.
+                ' Returns Nothing when the key cannot be opened or the UpdaterServer value is
+                ' absent.
                 sServerName = hklm.GetValue("UpdaterServer")
             Catch ex As Exception
 
@@ -980,10 +984,10 @@ Module GlobalMod
                 ' is used.
                 iPos = InStr(1, sCFG, CPROGLANG, CompareMethod.Binary)
                 iPos = InStr(iPos + 1, UCase(sCFG), "SERVER=", CompareMethod.Binary)
-                iPos2 = InStr(iPos + 1, sCFG, Chr(13), CompareMethod.Binary)
+                iPos2 = InStr(iPos + 1, Replace(sCFG, Chr(10), Chr(13)), Chr(13), CompareMethod.Binary)
+                If iPos2 = 0 Then iPos2 = Len(sCFG) + 1
                 ' 7 is the length of "SERVER=". For "[ENGLISH]\r\nServer=SQL1\r\n" the result is
-                ' "SQL1". If no CR follows the value, iPos2 is 0, the negative length makes Mid
-                ' throw, and the method returns False.
+                ' "SQL1"; the value ends at the first CR or LF, or at the end of the file.
                 vProgServer = Mid(sCFG, iPos + 7, iPos2 - iPos - 7)
 
                 If Not IsNothing(vProgServer) And Not IsNothing(vProgPath) And Not IsNothing(vProgDrive) Then

@@ -4,7 +4,7 @@
 ''' </summary>
 <Collection("Workstation")>
 Public Class SharedRules
-    ''' <summary>No framework registered: IsAvailable and IsGacAvailable say why, and each instance answers from its first search.</summary>
+    ''' <summary>No framework registered: IsAvailable and IsGacAvailable say why, and each instance answers from its first search; a tool's long output is read while it runs.</summary>
     <Fact>
     Public Sub NetCom_AnswersOnceWhenNoFrameworkIsRegistered()
         NewDrive()
@@ -21,6 +21,15 @@ Public Class SharedRules
         Dim m As New RenmeVo.Cls_NetCom() With {.FenbeNexNetFolder = "Program Files (x86)\FenbeNex\Bin"}
         Assert.False(m.ProcessFile(3, "Lib.dll", False, s))
         Assert.Equal(" Gacutil not found :Program Files (x86)\FenbeNex\Bin\GACUTIL.exe", s)
+
+        ' A tool that writes more than a pipe holds still ends, and its fourth line counts. (Mono
+        ' takes the quotes that RunProg puts round the name as part of it, so the file has them.)
+        File.WriteAllText("""gac""", "#!/bin/sh" & vbLf & "printf '1\n2\n3\nAssembly successfully added to the cache\n'; seq 100000" & vbLf)
+        Process.Start("chmod", "+x '""gac""'").WaitForExit()
+        Dim args As Object() = {"gac", " /if Lib.dll", "Lib.GAC", 3, True, ""}
+        Dim run = Threading.Tasks.Task.Run(Function() CallPrivate(New RenmeVo.Cls_NetCom(), "RunProg", args))
+        Assert.True(run.Wait(60000))
+        Assert.True(CBool(run.Result), CStr(args(5)))
     End Sub
 
     ''' <summary>The licence type is refused (-1) without a connection, without a row, and where the database lacks the table (with the SQL error shown).</summary>

@@ -70,6 +70,7 @@ Class Cls_NetCom
             pReg_FileKey = Registry.LocalMachine.OpenSubKey(CNETKEY, False)
             If Not pReg_FileKey Is Nothing Then
                 pStr_Dir = pReg_FileKey.GetValue(CINSROOT) 'dir to read from 
+                pReg_FileKey.Close()
                 Debug.WriteLine(pStr_Dir)
                 If pStr_Dir.Length > 0 Then
                     ' The install root is joined without adding a separator, so the registry value
@@ -127,8 +128,9 @@ Class Cls_NetCom
             If File.Exists(vDrv & c_sWISYSNETFOLDER & CGACUTIL) Then
                 pStr_GacDir = vDrv & c_sWISYSNETFOLDER
                 pInt_GacFnd = 1
+            Else
+                vResult = " Gacutil not found :" & vDrv & c_sWISYSNETFOLDER & CGACUTIL
             End If
-            vResult = " Gacutil not found :" & vDrv & c_sWISYSNETFOLDER & CGACUTIL
         End If
         Return (pInt_GacFnd = 1)
     End Function
@@ -243,7 +245,8 @@ Class Cls_NetCom
         Dim pInt_Fnd As Integer = 0
         Dim bRet As Boolean = False
         Dim pStr_Err As String = ""
-        Dim FBStream As StreamReader
+        Dim FBStream As TextReader = Nothing
+        Dim tErr As Threading.Tasks.Task(Of String) = Nothing
         Dim pStr_Out As StreamWriter
         Try
 
@@ -263,13 +266,18 @@ Class Cls_NetCom
                     .StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                     If .Start Then
                     End If
+                    ' Both redirected streams are read before the wait: a tool that fills a pipe
+                    ' nobody reads would block and never exit.
+                    If vOut.Length > 0 Then
+                        tErr = .StandardError.ReadToEndAsync()
+                        FBStream = New StringReader(.StandardOutput.ReadToEnd())
+                    End If
                     'Wait until it exits as the gac can take a while
                     .WaitForExit(-1)
                     bRet = True
 
                     If vOut.Length > 0 Then
                         bRet = False 'force validation
-                        FBStream = .StandardOutput
                         If Not FBStream Is Nothing Then
                             ' The log is replaced on each run, so it only ever shows the latest
                             ' output.
@@ -316,7 +324,7 @@ Class Cls_NetCom
                             End If
                             ' Any non-blank standard error text fails the call even after a
                             ' success line was seen. It is appended to vResult and to the log.
-                            pStr_line = .StandardError.ReadToEnd 'REM CHECK ERR
+                            pStr_line = tErr.Result 'REM CHECK ERR
                             If Not pStr_line Is Nothing Then
                                 If pStr_line.Trim.Length > 0 Then
                                     bRet = False
@@ -360,7 +368,8 @@ Class Cls_NetCom
             ' is written only when the current value differs.
             If IsNothing(Key) Then
                 Key = Registry.LocalMachine.OpenSubKey(CNETFOLDER, True)
-                Key.CreateSubKey("FenbeNex")
+                Key.CreateSubKey("FenbeNex").Close()
+                Key.Close()
                 Key = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\.NETFramework\AssemblyFolders\FenbeNex", True)
             End If
 
@@ -383,7 +392,8 @@ Class Cls_NetCom
             ' native key has already been written.
             If IsNothing(Key) Then
                 Key = Registry.LocalMachine.OpenSubKey(C64NETFOLDER, True)
-                Key.CreateSubKey("FenbeNex")
+                Key.CreateSubKey("FenbeNex").Close()
+                Key.Close()
                 Key = Registry.LocalMachine.OpenSubKey("SOFTWARE\Wow6432Node\Microsoft\.NETFramework\AssemblyFolders\FenbeNex", True)
             End If
 

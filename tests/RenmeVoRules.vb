@@ -277,6 +277,26 @@ Public Class RenmeVoRules
         Assert.False(bOk)
     End Sub
 
+    ''' <summary>R15: where the silent run cannot make its own event source (a file stands in the way, as missing rights would), it still logs, under the Application log's source.</summary>
+    <Fact>
+    Public Sub Silent_LogsWhenItsEventSourceCannotBeMade()
+        ResetRenmeVo()
+        Dim sStore As String = Path.Combine(NewDrive(), "eventlog")
+        Directory.CreateDirectory(Path.Combine(sStore, "Application", "Application"))
+        File.WriteAllText(Path.Combine(sStore, "Application", "RenmeVo.clsSilent"), "")
+        Dim sType As String = Environment.GetEnvironmentVariable("MONO_EVENTLOG_TYPE")
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & sStore)
+        Try
+            Call New RenmeVo.clsSilent().Run()
+            Assert.Equal({"Application: RenmeVo.clsSilent @New()", "Application: Error: Unable to find License Type."}, EventMessages())
+        Finally
+            Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", sType)
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            File.Delete(Path.Combine(Application.StartupPath, "..", "AutoUpdater.log"))
+        End Try
+    End Sub
+
     ''' <summary>R7: a running program to update is closed first (frmRunningPrograms), and the runtimes are installed before the files.</summary>
     <Fact>
     Public Sub UpdateClick_ClosesRunningProgramsAndInstallsRuntimesFirst()

@@ -15,12 +15,19 @@ Public Class clsSilent
             m_sErrorBuffer = String.Empty
 
             m_oEventLog = New System.Diagnostics.EventLog
-            If Not System.Diagnostics.EventLog.SourceExists(Me.ToString) Then
-                System.Diagnostics.EventLog.CreateEventSource(Me.ToString.ToString, "Application")
-            End If
+            Dim sSource As String = Me.ToString
+            Try
+                If Not System.Diagnostics.EventLog.SourceExists(Me.ToString) Then
+                    System.Diagnostics.EventLog.CreateEventSource(Me.ToString.ToString, "Application")
+                End If
+            Catch ex As Exception
+                ' Making a source needs administrator rights; without them the entries go under
+                ' the Application log's own source.
+                sSource = "Application"
+            End Try
 
             'Define Event Log's Source and Log hives
-            Logger.Source = Me.ToString
+            Logger.Source = sSource
             Logger.Log = "Application"
 
             Logger.WriteEntry(Me.ToString & " @New()")
@@ -62,6 +69,7 @@ Public Class clsSilent
                 sMessage = "Error: Unable to find License Type. " & sErrorBuffer
                 Logger.WriteEntry(sMessage)
                 m_sErrorBuffer &= sMessage & vbCrLf
+                iReturnCode = 1
                 Exit Sub
             End If
             Select Case iLicense
@@ -81,6 +89,7 @@ Public Class clsSilent
                     "Please adjust your contract records or install the right Macola client and then retry Fenbenex Client Updater." & vbCrLf & sErrorBuffer
                 Logger.WriteEntry(sMessage)
                 m_sErrorBuffer &= sMessage & vbCrLf
+                iReturnCode = 1
                 Exit Sub
             End If
 
@@ -106,6 +115,7 @@ Public Class clsSilent
                 sMessage = "Error: " & sResults
                 Logger.WriteEntry(sMessage)
                 m_sErrorBuffer = sMessage & vbCrLf
+                iReturnCode = 1
                 Exit Sub
             End If
 
@@ -128,6 +138,7 @@ Public Class clsSilent
                 sMessage = "Error: Update DataSet is empty."
                 Logger.WriteEntry(sMessage)
                 m_sErrorBuffer &= sMessage & vbCrLf
+                iReturnCode = 1
                 Exit Sub
             End If
 
@@ -173,6 +184,7 @@ Public Class clsSilent
             sErr = ex.Message
             Logger.WriteEntry("Error: " & sErr)
             m_sErrorBuffer &= sErr & vbCrLf
+            iReturnCode = 1
             Exit Sub
         Finally
             If (iReturnCode <> 0) Then
@@ -421,7 +433,8 @@ Public Class clsSilent
                 vErrorBuffer &= sErrorBuffer & vbCrLf
             End If
             sSourceFile = Application.StartupPath
-            sOutFile = "X"
+            ' A failed download writes nothing.
+            sOutFile = If(bGot, "X", "")
             Do While Not sOutFile.Length = 0
                 '-- Create the file into the targetdir from Macola, and startup the next command '
                 bRtnVal = CreateFile(sOutFile, sSourceFile & "\Interop.IWshRuntimeLibrary.dll", abFileAttachment)
@@ -461,7 +474,8 @@ Public Class clsSilent
                         System.IO.Directory.CreateDirectory(sLnkTargetDir)
                     End If
 
-                    sOutFile = "X"
+                    ' A failed download writes nothing.
+                    sOutFile = If(bGot, "X", "")
                     Do While Not sOutFile.Length = 0
                         '-- Create the file into the targetdir from Macola, and startup the next command '
                         bRtnVal = CreateFile(sOutFile, sLnkTargetDir & "\" & drShort("itemcode").ToString.Trim, abFileAttachment)

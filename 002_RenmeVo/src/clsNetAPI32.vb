@@ -13,14 +13,14 @@ Public Class clsNetAPI32
     Private Structure SERVER_INFO_100
         Dim sv100_platform_id As Integer
         ''' <summary>
-        ''' Holds a pointer as a 32-bit Integer, so the structure size and the ToInt32 arithmetic
-        ''' below assume a 32-bit process.
+        ''' Holds a pointer as an IntPtr, so the structure size and the arithmetic below fit a
+        ''' 32-bit and a 64-bit process.
         ''' </summary>
-        Dim sv100_name As Integer   'Pointer to a String
+        Dim sv100_name As IntPtr   'Pointer to a String
     End Structure
 
     ' WinNT definition
-    Private Declare Unicode Function NetServerEnum Lib "netapi32" (ByVal servername As IntPtr, ByVal level As Integer, ByRef bufptr As IntPtr, ByVal prefmaxlen As Integer, ByRef entriesread As Integer, ByRef totalentries As Integer, ByVal servertype As Integer, ByVal domain As IntPtr, ByVal resume_handle As Integer) As Integer
+    Private Declare Unicode Function NetServerEnum Lib "netapi32" (ByVal servername As IntPtr, ByVal level As Integer, ByRef bufptr As IntPtr, ByVal prefmaxlen As Integer, ByRef entriesread As Integer, ByRef totalentries As Integer, ByVal servertype As Integer, ByVal domain As IntPtr, ByRef resume_handle As Integer) As Integer
     Private Declare Function NetApiBufferFree Lib "netapi32" (ByVal BufPtr As IntPtr) As Integer
 
     Public Function GetListOfServers(ByRef colSQLServers As Collection) As Boolean
@@ -57,10 +57,11 @@ Public Class clsNetAPI32
 
             For intPos = 0 To total_read - 1
 
-                ' Entries are contiguous; with an 8-byte entry, entry 2 sits at base + 16.
-                pinteger = New IntPtr(bufptr.ToInt32() + SERVER_INFO_100Size * intPos)
+                ' Entries are contiguous, one entry size apart: 8 bytes in a 32-bit process and 16
+                ' in a 64-bit one, so entry 2 sits at base + 16 or base + 32.
+                pinteger = New IntPtr(bufptr.ToInt64() + SERVER_INFO_100Size * intPos)
                 ServerInfo = CType(Marshal.PtrToStructure(pinteger, GetType(SERVER_INFO_100)), SERVER_INFO_100)
-                pinteger = New IntPtr(ServerInfo.sv100_name)
+                pinteger = ServerInfo.sv100_name
 
                 myCollection.Add(Marshal.PtrToStringUni(pinteger))
 

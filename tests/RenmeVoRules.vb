@@ -152,7 +152,7 @@ Public Class RenmeVoRules
         Assert.Equal(sX86 & "|Arguments=-x", Lines("e.lnk"))
     End Sub
 
-    ''' <summary>On a 32-bit workstation (Start.Main's 32-bit keys): no ES client key, no Paths key, no updater server.</summary>
+    ''' <summary>On a 32-bit workstation (Start.Main's 32-bit keys): no ES client key, no Paths key, no updater server, no FenbeNex key.</summary>
     <Fact>
     Public Sub GetESInfo_FailsOnAMissingKeyOrServer()
         PrepareWorkstation()
@@ -168,6 +168,10 @@ Public Class RenmeVoRules
         Assert.False(RenmeVo.GlobalMod.GetESInfo(sServer, sPath, sDrive, sErr))
         Assert.Contains("NullReferenceException", sErr)
         lm.CreateSubKey(RenmeVo.GlobalMod.CEXACTINFOLM & "Paths").SetValue("Root", "C:\Exact")
+        sErr = ""
+        Assert.False(RenmeVo.GlobalMod.GetESInfo(sServer, sPath, sDrive, sErr))
+        Assert.Equal("Server: [] Path: [C:\Exact] Drive: [C:\]", sErr)
+        lm.DeleteSubKeyTree("SOFTWARE\FenbeNex")
         sErr = ""
         Assert.False(RenmeVo.GlobalMod.GetESInfo(sServer, sPath, sDrive, sErr))
         Assert.Equal("Server: [] Path: [C:\Exact] Drive: [C:\]", sErr)
@@ -243,6 +247,54 @@ Public Class RenmeVoRules
         Assert.Equal("0|" & New Date(2026, 12, 15, 12, 0, 0).ToString() & "|", Read(BuiltExe("BrinoVex")))
         Assert.StartsWith("-1||", Read(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Fenbenex.AllSystem.v4.1.dll")))
         Assert.Equal("-1||The file [nowhere.exe] does not exist.", Read("nowhere.exe"))
+        ' A day-first workstation reads the same month-first version.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Assert.Equal("0|" & New Date(2026, 12, 15, 12, 0, 0).ToString() & "|", Read(BuiltExe("BrinoVex")))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    ''' <summary>The older window's classes: the product key made on first run, and a null attachment is no download.</summary>
+    <Fact>
+    Public Sub ClientUpdaterClasses_MakeTheProductKeyAndRefuseANullAttachment()
+        PrepareWorkstation()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\FenbeNex")
+        Using key = New RenmeVo.Cls_Update().CreateFenbenexReg()
+            Assert.Equal("HKEY_LOCAL_MACHINE\SOFTWARE\FenbeNex", key.Name, ignoreCase:=True)
+        End Using
+        ClearProducts()
+        Sqlite("insert into wsProductUpdater(itemcode, register, filetype, release) values('null.dll', 0, 'w', 'ES')")
+        Dim sql As New RenmeVo.Cls_SQLControl()
+        Assert.True(sql.SetSqlConnwDB(Server, "FenbeNex", "wisysuser", "x", False, ""))
+        Dim bOk As Boolean
+        Using d As New Dialogs()
+            sql.GetAttachment("select attachment from wsproductupdater where itemcode = 'null.dll'", bOk)
+            Assert.StartsWith("GetAttachment:", d.AllText())
+        End Using
+        Assert.False(bOk)
+    End Sub
+
+    ''' <summary>R15: where the silent run cannot make its own event source (a file stands in the way, as missing rights would), it still logs, under the Application log's source.</summary>
+    <Fact>
+    Public Sub Silent_LogsWhenItsEventSourceCannotBeMade()
+        ResetRenmeVo()
+        Dim sStore As String = Path.Combine(NewDrive(), "eventlog")
+        Directory.CreateDirectory(Path.Combine(sStore, "Application", "Application"))
+        File.WriteAllText(Path.Combine(sStore, "Application", "RenmeVo.clsSilent"), "")
+        Dim sType As String = Environment.GetEnvironmentVariable("MONO_EVENTLOG_TYPE")
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & sStore)
+        Try
+            Call New RenmeVo.clsSilent().Run()
+            Assert.Equal({"Application: RenmeVo.clsSilent @New()", "Application: Error: Unable to find License Type."}, EventMessages())
+        Finally
+            Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", sType)
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            File.Delete(Path.Combine(Application.StartupPath, "..", "AutoUpdater.log"))
+        End Try
     End Sub
 
     ''' <summary>R7: a running program to update is closed first (frmRunningPrograms), and the runtimes are installed before the files.</summary>

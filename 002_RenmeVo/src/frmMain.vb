@@ -483,7 +483,8 @@ Public Class frmMain
                 XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
             pStr_Dir = Application.StartupPath
-            pStr_RtnError = "X"
+            ' A failed download writes nothing.
+            pStr_RtnError = If(pBol_Error, "X", "")
             Do While pStr_RtnError.Length > 0
                 bblErr = CreateFile(pStr_RtnError, pStr_Dir & "\" & "Interop.IWshRuntimeLibrary.dll", pByt_Image)
                 If pStr_RtnError.Length > 0 Then
@@ -514,7 +515,7 @@ Public Class frmMain
                     'Create the directory structure
                     Directory.CreateDirectory(pStr_Dir)
                 End If
-                pStr_RtnError = "X"
+                pStr_RtnError = If(pBol_Error, "X", "")
                 While pStr_RtnError.Length > 0
                     bblErr = CreateFile(pStr_RtnError, pStr_Dir & "\" & rw("itemcode").ToString.Trim, pByt_Image)
                     If pStr_RtnError.Length > 0 Then

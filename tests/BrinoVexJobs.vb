@@ -42,34 +42,25 @@ Public Class BrinoVexJobs
     Public Sub B1_ReportsMissingTableOrFile()
         Dim drive As String = NewDrive()
         BrinoVex.ModStartUp.g_sConnectionString = "data source=" & Server & ";initial catalog=" & CatalogWithoutTables() & ";User Id=wisysuser;Password=x;POOLING=FALSE"
-        Using d As New Dialogs()
-            Dim f As New BrinoVex.frmMain()
-            f.Show()
-            Assert.True(WaitFor(Function() f.IsDisposed, 60))
-            Assert.Equal(2, d.Texts.Count)
-            Assert.StartsWith("GetDataSetwConn SQL Error:SELECT itemcode, fileversion, targetdir, register, filetype, Contract FROM wsProductUpdater", d.Texts(0))
-            Assert.Equal("Error Finding Table", d.Texts(1))
-        End Using
-        Using d As New Dialogs()
-            Dim r As New BrinoVex.frmClientRenew()
-            r.Show()
-            Assert.True(WaitFor(Function() r.IsDisposed, 60))
-            Assert.Equal(2, d.Texts.Count)
-            Assert.StartsWith("GetDataSetwConn SQL Error:SELECT itemcode", d.Texts(0))
-            Assert.Equal("Error finding table", d.Texts(1))
-        End Using
+        ShowsTwoMessages(Function() New BrinoVex.frmMain(), "GetDataSetwConn SQL Error:SELECT itemcode, fileversion, targetdir, register, filetype, Contract FROM wsProductUpdater", "Error Finding Table")
+        ShowsTwoMessages(Function() New BrinoVex.frmClientRenew(), "GetDataSetwConn SQL Error:SELECT itemcode", "Error finding table")
         ClearProducts()
         AddProduct("RenmeVo.exe", #12/15/2026 12:00:00 PM#, RenewTarget, 0, "w", "ES", Nothing)
         BrinoVex.ModStartUp.g_sConnectionString = "data source=" & Server & ";initial catalog=FenbeNex;User Id=wisysuser;Password=x;POOLING=FALSE"
+        ShowsTwoMessages(Function() New BrinoVex.frmMain(), "GetAttachment:", "Failed to Update the FenbeNex Client Updater")
+        Assert.False(Directory.Exists(Path.Combine(drive, "Program Files (x86)")))
+    End Sub
+
+    ''' <summary>Shows the window, which closes itself after two messages: the first starts with sFirst, the second is sSecond.</summary>
+    Private Shared Sub ShowsTwoMessages(newForm As Func(Of Form), sFirst As String, sSecond As String)
         Using d As New Dialogs()
-            Dim f As New BrinoVex.frmMain()
+            Dim f As Form = newForm()
             f.Show()
             Assert.True(WaitFor(Function() f.IsDisposed, 60))
             Assert.Equal(2, d.Texts.Count)
-            Assert.StartsWith("GetAttachment:", d.Texts(0))
-            Assert.Equal("Failed to Update the FenbeNex Client Updater", d.Texts(1))
+            Assert.StartsWith(sFirst, d.Texts(0))
+            Assert.Equal(sSecond, d.Texts(1))
         End Using
-        Assert.False(Directory.Exists(Path.Combine(drive, "Program Files (x86)")))
     End Sub
 
     ''' <summary>B1: the FenbeNex key is made under SOFTWARE when it is missing, and that key is handed back.</summary>

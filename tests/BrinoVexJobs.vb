@@ -3,9 +3,9 @@
 Public Class BrinoVexJobs
     Private Const RenewTarget As String = "\\Program Files\FenbeNex\Client Updater"
 
-    ''' <summary>B1: started as RenmeVo starts it, BrinoVex writes the server's RenmeVo.exe into the Client Updater folder, records it in Files.xml, reports success and starts RenmeVo again (which asks for its server); a second run downloads nothing.</summary>
+    ''' <summary>Started as RenmeVo starts it, BrinoVex writes the server's RenmeVo.exe into the Client Updater folder, records it in Files.xml, reports success and starts RenmeVo again (which asks for its server); a second run downloads nothing.</summary>
     <Fact>
-    Public Sub B1_RenewsClientUpdater()
+    Public Sub RenewsClientUpdater()
         Dim sDir As String = InstallBrinoVex(NewDrive())
         Dim exe As Byte() = File.ReadAllBytes(BuiltExe("RenmeVo"))
         ClearProducts()
@@ -37,9 +37,9 @@ Public Class BrinoVexJobs
         Assert.True(WaitFor(Function() Not WindowNames().Contains("SQL Server Credentials"), 30))
     End Sub
 
-    ''' <summary>B1: a server database without the product table is reported (by the renew window and by the renew screen, which then closes), and so is a product row without its file; nothing is renewed.</summary>
+    ''' <summary>A server database without the product table is reported (by the renew window and by the renew screen, which then closes), and so is a product row without its file; nothing is renewed.</summary>
     <Fact>
-    Public Sub B1_ReportsMissingTableOrFile()
+    Public Sub ReportsMissingTableOrFile()
         Dim drive As String = NewDrive()
         BrinoVex.ModStartUp.g_sConnectionString = "data source=" & Server & ";initial catalog=" & CatalogWithoutTables() & ";User Id=wisysuser;Password=x;POOLING=FALSE"
         ShowsTwoMessages(Function() New BrinoVex.frmMain(), "GetDataSetwConn SQL Error:SELECT itemcode, fileversion, targetdir, register, filetype, Contract FROM wsProductUpdater", "Error Finding Table")
@@ -63,18 +63,18 @@ Public Class BrinoVexJobs
         End Using
     End Sub
 
-    ''' <summary>B1: the FenbeNex key is made under SOFTWARE when it is missing, and that key is handed back.</summary>
+    ''' <summary>The FenbeNex key is made under SOFTWARE when it is missing, and that key is handed back.</summary>
     <Fact>
-    Public Sub B1_MakesFenbenexKey()
+    Public Sub MakesFenbenexKey()
         Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\FenbeNex", False)
         Dim reg = New BrinoVex.Cls_Update().CreateFenbenexReg()
         Assert.Equal("HKEY_LOCAL_MACHINE\SOFTWARE\FenbeNex", reg.Name, ignoreCase:=True)
         reg.Close()
     End Sub
 
-    ''' <summary>B2: the silent renew (-MS -R) installs a missing RenmeVo.exe, replaces an older one by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R, deletes its temporary copy and logs each step without an error.</summary>
+    ''' <summary>The silent renew (-MS -R) installs a missing RenmeVo.exe, replaces an older one by the server's newer one (versions read from the files), keeps one as new, relaunches RenmeVo with -MS -R, deletes its temporary copy and logs each step without an error.</summary>
     <Fact>
-    Public Sub B2_SilentRenewReplacesOlderClientUpdater()
+    Public Sub SilentRenewReplacesOlderClientUpdater()
         Dim sDir As String = InstallBrinoVex(NewDrive())
         Dim built As Byte() = File.ReadAllBytes(BuiltExe("RenmeVo"))
         Dim renmeVo As String = Path.Combine(sDir, "RenmeVo.exe")
@@ -96,9 +96,9 @@ Public Class BrinoVexJobs
         Next
     End Sub
 
-    ''' <summary>B3: each character becomes four hex digits (its code times the key's sum, 511), and Decrypt reverses it.</summary>
+    ''' <summary>Each character becomes four hex digits (its code times the key's sum, 511), and Decrypt reverses it.</summary>
     <Fact>
-    Public Sub B3_EncryptDecrypt()
+    Public Sub EncryptDecrypt()
         Assert.Equal("81BF", BrinoVex.Encryption.Encrypt("A"))
         Dim sSecret As String = "Pass word 1!"
         Dim sHex As String = BrinoVex.Encryption.Encrypt(sSecret)

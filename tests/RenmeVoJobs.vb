@@ -1,9 +1,9 @@
 ''' <summary>RenmeVo's jobs, one short test each, through the program's own classes.</summary>
 <Collection("Workstation")>
 Public Class RenmeVoJobs
-    ''' <summary>R1: without administrator rights the program warns and stops; silent mode stops without a word.</summary>
+    ''' <summary>Without administrator rights the program warns and stops; silent mode stops without a word.</summary>
     <Fact>
-    Public Sub R1_RefusesToRunWithoutAdministratorRights()
+    Public Sub RefusesToRunWithoutAdministratorRights()
         Dim sExe As String = Path.Combine(NewDrive(), "RenmeVo.exe") ' a copy that the unprivileged user can read
         For Each sFile In Directory.GetFiles(Path.GetDirectoryName(BuiltExe("RenmeVo")))
             File.Copy(sFile, Path.Combine(Environment.CurrentDirectory, Path.GetFileName(sFile)))
@@ -18,9 +18,9 @@ Public Class RenmeVoJobs
         Assert.DoesNotContain("SQL Server Credentials", WindowNames())
     End Sub
 
-    ''' <summary>R3: no licence type on the server gives the message, and the window closes.</summary>
+    ''' <summary>No licence type on the server gives the message, and the window closes.</summary>
     <Fact>
-    Public Sub R3_LicenceCheckRefusesWithoutLicenceType()
+    Public Sub LicenceCheckRefusesWithoutLicenceType()
         ResetRenmeVo()
         NewDrive()
         Using d As New Dialogs()
@@ -31,9 +31,9 @@ Public Class RenmeVoJobs
         End Using
     End Sub
 
-    ''' <summary>R2: the server window offers the remembered server; OK tests the connection and stores the server (g_sServer, registry, Startup.xml; the file's ACL step fails on this host and its error is shown) and the main window opens; Cancel ends the program; LoadConnection hands the server back.</summary>
+    ''' <summary>The server window offers the remembered server; OK tests the connection and stores the server (g_sServer, registry, Startup.xml; the file's ACL step fails on this host and its error is shown) and the main window opens; Cancel ends the program; LoadConnection hands the server back.</summary>
     <Fact>
-    Public Sub R2_ChooseUpdateServer()
+    Public Sub ChooseUpdateServer()
         ResetRenmeVo()
         NewDrive()
         Dim startup As String = Path.Combine(CommonData, "Fenbenex", "Agility", "Startup.xml")
@@ -76,9 +76,9 @@ Public Class RenmeVoJobs
         File.Delete(startup)
     End Sub
 
-    ''' <summary>R9: Tools > Options > View server / View macola product show the server and the ERP product.</summary>
+    ''' <summary>Tools > Options > View server / View macola product show the server and the ERP product.</summary>
     <Fact>
-    Public Sub R9_ViewServerAndErpProduct()
+    Public Sub ViewServerAndErpProduct()
         ResetRenmeVo()
         RenmeVo.GlobalMod.g_sMacVersion = "Progression"
         Using d As New Dialogs(), f As New RenmeVo.frmMain()
@@ -88,12 +88,12 @@ Public Class RenmeVoJobs
         End Using
     End Sub
 
-    ''' <summary>R10: Help > About shows the shared library's about screen with the connection; the version message behind it gives the library's build and the server's batch version.</summary>
+    ''' <summary>Help > About shows the shared library's about screen with the connection; the version message behind it gives the library's build and the server's batch version.</summary>
     <Fact>
-    Public Sub R10_AboutShowsLibraryScreenElseVersionMessage()
+    Public Sub AboutShowsLibraryScreenElseVersionMessage()
         ResetRenmeVo()
         NewDriveWithLibrary()
-        Sqlite("insert into wsHistUpdater(Contract, FName, FSize, FStatus, FDate, FDesc, FVersion, FDone) values ('PES', 'R10', '27', 'Done', 'Update', 'batch', '4.0', 1)")
+        Sqlite("insert into wsHistUpdater(Contract, FName, FSize, FStatus, FDate, FDesc, FVersion, FDone) values ('PES', 'About', '27', 'Done', 'Update', 'batch', '4.0', 1)")
         Try
             Dim about As String = ""
             Using d As New Dialogs(), f As New RenmeVo.frmMain()
@@ -110,13 +110,13 @@ Public Class RenmeVoJobs
             Assert.StartsWith("About FenbeNex Client Updater", about)
             Assert.Contains("Server: " & Server, about)
         Finally
-            Sqlite("delete from wsHistUpdater where FName = 'R10'")
+            Sqlite("delete from wsHistUpdater where FName = 'About'")
         End Try
     End Sub
 
-    ''' <summary>R11: with build 561 of the shared library in ..\bin the debug flags entry shows; frmDebug lists the flags (building the INI when missing), and a changed flag is saved.</summary>
+    ''' <summary>With build 561 of the shared library in ..\bin the debug flags entry shows; frmDebug lists the flags (building the INI when missing), and a changed flag is saved.</summary>
     <Fact>
-    Public Sub R11_SetDebugFlags()
+    Public Sub SetDebugFlags()
         ResetRenmeVo()
         NewDriveWithLibrary()
         Dim ini As String = Path.Combine(CommonData, "Fenbenex", "DebugFlags.ini")
@@ -140,9 +140,9 @@ Public Class RenmeVoJobs
         File.Delete(ini)
     End Sub
 
-    ''' <summary>R11: below build 561 the debug flags and sync entries stay hidden.</summary>
+    ''' <summary>Below build 561 the debug flags and sync entries stay hidden.</summary>
     <Fact>
-    Public Sub R11_DebugMenuHiddenBelowBuild561()
+    Public Sub DebugMenuHiddenBelowBuild561()
         ResetRenmeVo()
         NewDriveWithLibrary("560")
         Using f As New RenmeVo.frmMain()
@@ -152,9 +152,9 @@ Public Class RenmeVoJobs
         End Using
     End Sub
 
-    ''' <summary>R12: Sync silent settings says so when the client service is not installed, else writes the server into its config file.</summary>
+    ''' <summary>Sync silent settings says so when the client service is not installed, else writes the server into its config file.</summary>
     <Fact>
-    Public Sub R12_SyncSilentSettings()
+    Public Sub SyncSilentSettings()
         ResetRenmeVo()
         Dim config As String = Path.Combine(NewDriveWithLibrary(), "FenbeNex Client Service", "FenbenexClientService.exe.config")
         Using d As New Dialogs(), f As New RenmeVo.frmMain()
@@ -168,9 +168,9 @@ Public Class RenmeVoJobs
         Assert.Contains("<value>" & Server & "</value>", File.ReadAllText(config))
     End Sub
 
-    ''' <summary>R13: File > Exit closes at once; while an update runs it asks first: No keeps the window, Yes closes it.</summary>
+    ''' <summary>File > Exit closes at once; while an update runs it asks first: No keeps the window, Yes closes it.</summary>
     <Fact>
-    Public Sub R13_ExitWarnsWhileAnUpdateRuns()
+    Public Sub ExitWarnsWhileAnUpdateRuns()
         ResetRenmeVo()
         Using d As New Dialogs(DialogResult.No)
             Dim f As New RenmeVo.frmMain()
@@ -191,9 +191,9 @@ Public Class RenmeVoJobs
         End Using
     End Sub
 
-    ''' <summary>R14: in auto mode the listed files are updated without a click; then the window closes and starts the -EXE program.</summary>
+    ''' <summary>In auto mode the listed files are updated without a click; then the window closes and starts the -EXE program.</summary>
     <Fact>
-    Public Sub R14_AutoModeUpdatesClosesAndRelaunches()
+    Public Sub AutoModeUpdatesClosesAndRelaunches()
         ResetRenmeVo()
         Dim drive As String = NewDrive()
         ClearProducts()
@@ -222,9 +222,9 @@ Public Class RenmeVoJobs
         End Try
     End Sub
 
-    ''' <summary>R15: silent mode, as users run it, shows no window and logs the licence refusal to the event log; behind the check the update runs only when the AUTO row allows it, writes the files and logs its steps.</summary>
+    ''' <summary>Silent mode, as users run it, shows no window and logs the licence refusal to the event log; behind the check the update runs only when the AUTO row allows it, writes the files and logs its steps.</summary>
     <Fact>
-    Public Sub R15_SilentModeLogsAndUpdates()
+    Public Sub SilentModeLogsAndUpdates()
         ResetRenmeVo()
         Dim drive As String = NewDrive()
         Dim before As Integer = EventMessages().Count

@@ -1,4 +1,4 @@
-''' <summary>The rules and error paths that RenmeVo's jobs R4 to R8 rest on.</summary>
+''' <summary>The rules and error paths that RenmeVo's update jobs rest on.</summary>
 <Collection("Workstation")>
 Public Class RenmeVoRules
     Private Shared ReadOnly V As New Date(2026, 3, 1, 9, 30, 0)
@@ -277,7 +277,7 @@ Public Class RenmeVoRules
         Assert.False(bOk)
     End Sub
 
-    ''' <summary>R15: where the silent run cannot make its own event source (a file stands in the way, as missing rights would), it still logs, under the Application log's source.</summary>
+    ''' <summary>Where the silent run cannot make its own event source (a file stands in the way, as missing rights would), it still logs, under the Application log's source.</summary>
     <Fact>
     Public Sub Silent_LogsWhenItsEventSourceCannotBeMade()
         ResetRenmeVo()
@@ -297,7 +297,7 @@ Public Class RenmeVoRules
         End Try
     End Sub
 
-    ''' <summary>R7: a running program to update is closed first (frmRunningPrograms), and the runtimes are installed before the files.</summary>
+    ''' <summary>A running program to update is closed first (frmRunningPrograms), and the runtimes are installed before the files.</summary>
     <Fact>
     Public Sub UpdateClick_ClosesRunningProgramsAndInstallsRuntimesFirst()
         Dim sDrive As String = PrepareWorkstation()
@@ -328,7 +328,7 @@ Public Class RenmeVoRules
         End Try
     End Sub
 
-    ''' <summary>R7: a file that cannot be written asks Retry/Cancel; Cancel leaves it out of the history and the update goes on.</summary>
+    ''' <summary>A file that cannot be written asks Retry/Cancel; Cancel leaves it out of the history and the update goes on.</summary>
     <Fact>
     Public Sub UpdateClient_CancelledWriteIsNotRecorded()
         PrepareWorkstation()
@@ -352,7 +352,7 @@ Public Class RenmeVoRules
         End Try
     End Sub
 
-    ''' <summary>R6: with nothing due the count line says so, Update is off, and the runtimes are offered.</summary>
+    ''' <summary>With nothing due the count line says so, Update is off, and the runtimes are offered.</summary>
     <Fact>
     Public Sub CheckFilesDone_OffersRuntimesWhenNothingElseIsDue()
         PrepareWorkstation()

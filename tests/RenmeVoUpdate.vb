@@ -1,14 +1,14 @@
 ''' <summary>
-''' RenmeVo's update jobs behind the licence check (R4 to R8), one short test each, through the code
+''' RenmeVo's update jobs behind the licence check, one short test each, through the code
 ''' that LoadFiles, the Update button and the menu run once the check has passed.
 ''' </summary>
 <Collection("Workstation")>
 Public Class RenmeVoUpdate
     Private Shared ReadOnly Version As New Date(2026, 3, 1, 9, 30, 0)
 
-    ''' <summary>R4: the ES client is found from its registry keys; with two clients the version window asks once; the choice is kept in SOFTWARE\FenbeNex, made on a first run.</summary>
+    ''' <summary>The ES client is found from its registry keys; with two clients the version window asks once; the choice is kept in SOFTWARE\FenbeNex, made on a first run.</summary>
     <Fact>
-    Public Sub R4_FindsTheErpClientAndAsksForTheVersionOnce()
+    Public Sub FindsTheErpClientAndAsksForTheVersionOnce()
         Dim sDrive As String = PrepareWorkstation()
         Dim lm = Microsoft.Win32.Registry.LocalMachine
         lm.OpenSubKey("SOFTWARE\FenbeNex", True).SetValue("UpdaterServer", "SRV01 SQLEXPRESS")
@@ -48,9 +48,9 @@ Public Class RenmeVoUpdate
         Assert.Equal("Progression", lm.OpenSubKey("SOFTWARE\FenbeNex").GetValue("ClientUpdaterVer"))
     End Sub
 
-    ''' <summary>R5: BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string, kept off its command line.</summary>
+    ''' <summary>BrinoVex.exe is renewed from the server; a newer RenmeVo.exe there hands over to it with the connection string, kept off its command line.</summary>
     <Fact>
-    Public Sub R5_RenewsBrinoVexAndHandsOverForANewerRenmeVo()
+    Public Sub RenewsBrinoVexAndHandsOverForANewerRenmeVo()
         Dim sDrive As String = PrepareWorkstation()
         ClearProducts()
         Dim brinoVex As Byte() = Text.Encoding.ASCII.GetBytes("#!/bin/sh" & vbLf & "printf '%s|%s' ""$*"" ""$FENBENEX_CONNECTION"" > handed-over.txt" & vbLf)
@@ -77,9 +77,9 @@ Public Class RenmeVoUpdate
         End Using
     End Sub
 
-    ''' <summary>R6: the files due for the client's release are shown in the grid with the count line.</summary>
+    ''' <summary>The files due for the client's release are shown in the grid with the count line.</summary>
     <Fact>
-    Public Sub R6_ListsTheFilesToUpdateInTheGrid()
+    Public Sub ListsTheFilesToUpdateInTheGrid()
         PrepareWorkstation()
         ClearProducts()
         AddProduct("Tool.exe", Version, "Tools", 0, "w", "ES", Bytes(1500, 1))
@@ -99,9 +99,9 @@ Public Class RenmeVoUpdate
         End Using
     End Sub
 
-    ''' <summary>R7: Update puts the files, the shortcut and the interop library in place and records the history and the batch.</summary>
+    ''' <summary>Update puts the files, the shortcut and the interop library in place and records the history and the batch.</summary>
     <Fact>
-    Public Sub R7_UpdateButtonPutsFilesInTheirFoldersAndRecordsThem()
+    Public Sub UpdateButtonPutsFilesInTheirFoldersAndRecordsThem()
         Dim sDrive As String = PrepareWorkstation()
         ClearProducts()
         Sqlite("delete from wsHistUpdater")
@@ -134,9 +134,9 @@ Public Class RenmeVoUpdate
         End Try
     End Sub
 
-    ''' <summary>R8: Update All, confirmed, deletes Files.xml and AutoUpdater.log and checks the server again.</summary>
+    ''' <summary>Update All, confirmed, deletes Files.xml and AutoUpdater.log and checks the server again.</summary>
     <Fact>
-    Public Sub R8_UpdateAllPurgesTheHistoryAndChecksAgain()
+    Public Sub UpdateAllPurgesTheHistoryAndChecksAgain()
         PrepareWorkstation()
         RenmeVo.GlobalMod.SetFileDateTime("PESTool.exew", Inv(Version))
         Dim sLog As String = Path.GetFullPath(Path.Combine(Application.StartupPath, "..", "AutoUpdater.log"))

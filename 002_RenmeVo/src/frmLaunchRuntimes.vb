@@ -1,4 +1,4 @@
-Imports NEW_Nodes_always
+Imports DevExpress.XtraEditors
 
 Public Class frmLaunchRuntimes
     Private pCls_Shell As Cls_Shell
@@ -26,11 +26,11 @@ Public Class frmLaunchRuntimes
     End Sub
 
     Public Sub LaunchFileType8(ByVal sFileName As String)
-        Dim sStr As String = ""
+        Dim sResult As String = ""
 
         With pCls_Shell
-            If Not .ProcessFile(8, sFileName, sStr) Then
-                XtraMessageBox.Show(Me, "<.Shell Run problem>: " & vbCrLf & vbCrLf & sStr, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If Not .ProcessFile(8, sFileName, sResult) Then
+                XtraMessageBox.Show(Me, "<.Shell Run problem>: " & vbCrLf & vbCrLf & sResult, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End With
 
@@ -66,8 +66,6 @@ Public Class frmLaunchRuntimes
         Return bImage
     End Function
     Public Function UpdateFiles() As Boolean
-        Dim iProgress As Int32 = 0
-        Dim bBuffer() As Byte = New Byte(16) {}
         Dim sSQL As String = ""
 
         Dim vOk As Boolean = False
@@ -126,7 +124,7 @@ Public Class frmLaunchRuntimes
             bwUpdate.ReportProgress(3000)
         End Try
     End Function
-    Private Sub GetFileType(ByVal vFileType As String, ByVal vOriginalTarget As String, ByVal vLocation As String, ByVal vVer As String, ByVal vRoot As String, ByVal vUserName As String, ByVal vDrive As String, ByRef vTargetDir As String)
+    Private Sub GetTargetDir(ByVal vFileType As String, ByVal vOriginalTarget As String, ByVal vLocation As String, ByVal vVer As String, ByVal vRoot As String, ByVal vUserName As String, ByVal vDrive As String, ByRef vTargetDir As String)
 
         Dim iLoc As Int32 = 0
         Try
@@ -143,7 +141,7 @@ Public Class frmLaunchRuntimes
                 If Strings.Left(vOriginalTarget, 2) = "\\" Then
 
 
-                    If Not Mid(vOriginalTarget.ToString.Trim, 1, 9) = "\\inetpub" Then
+                    If Not Mid(vOriginalTarget.Trim, 1, 9) = "\\inetpub" Then
                         If vFileType = "3" Then
                             vTargetDir = vDrive & Strings.Right(vOriginalTarget, vOriginalTarget.Length - 2) & "\" & vVer & "\Flex"
                         Else

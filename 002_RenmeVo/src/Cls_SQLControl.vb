@@ -240,7 +240,6 @@ Friend Class Cls_SQLControl
 
         Dim sAttachDate As String = ""
         Dim sTargetDir As String = ""
-        Dim vDir As String = ""
         Dim dr As DataRow
         Dim fsize As Integer
         Dim skb As String
@@ -358,23 +357,23 @@ Friend Class Cls_SQLControl
         Dim vNetStatus As String = ""
         Dim pCls_netCom As New Cls_NetCom
         Dim vDeskTopOk As Boolean = False
-        Dim vSkipDesktop As Boolean = False
+        Dim vOk2UpdateFile As Boolean = False
         Dim vStatus As String = ""
         Try
             Dim vReg As Microsoft.Win32.RegistryKey
             vReg = Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
 
             For Each dr As DataRow In dsFiles.Tables(0).Rows
-                vSkipDesktop = True
+                vOk2UpdateFile = True
                 iCountKeeper = iCountKeeper + 1
                 If vAuto < 1 Then
                     If dr("filetype").ToString = "S" Then
                         If vDeskTopNoPrompt Then
-                            vSkipDesktop = False
+                            vOk2UpdateFile = False
                         Else
                             If vDeskTopOk = False Then
-                                vSkipDesktop = GetDeskTopOk(dr("itemcode").ToString, dr("targetdir").ToString)
-                                If vSkipDesktop = True Then
+                                vOk2UpdateFile = GetDeskTopOk(dr("itemcode").ToString, dr("targetdir").ToString)
+                                If vOk2UpdateFile = True Then
                                     vDeskTopOk = True
                                 End If
                             End If
@@ -382,7 +381,7 @@ Friend Class Cls_SQLControl
                     End If
                 End If
 
-                If vSkipDesktop Then
+                If vOk2UpdateFile Then
                     sSqlString = "select attachment from wsproductupdater where itemcode = '" & _
                                  dr("itemcode").ToString.Replace("'", "''") & _
                                 "' and (filetype = '" & _
@@ -412,14 +411,14 @@ Friend Class Cls_SQLControl
                         End If
                         If vOk Then
                             If dr("register") = "1" Then
-                                Dim dos As New DllRegServer(dr("targetdir").ToString.Trim & "\" & dr("itemcode").ToString.Trim)
+                                Dim pDllReg As New DllRegServer(dr("targetdir").ToString.Trim & "\" & dr("itemcode").ToString.Trim)
                                 Try
-                                    dos.UnRegister()
+                                    pDllReg.UnRegister()
                                 Catch exc As Exception
 
                                 End Try
 
-                                dos.Register()
+                                pDllReg.Register()
 
                             ElseIf dr("register") = "3" _
                                     Or dr("register") = "4" _
@@ -511,7 +510,7 @@ Friend Class Cls_SQLControl
         Catch exp As Exception
 
         End Try
-        Return Nothing
+        Return 0
 
     End Function
     Private Function UpdateCurrBatch(ByVal vAssortment As String, ByVal vVer As String, ByVal vBatch As String, ByVal vDate As String, ByVal vInstall As String) As Boolean
@@ -523,7 +522,6 @@ Friend Class Cls_SQLControl
         Dim vBatch1 As String = vBatch.Trim
         Dim vDate1 As String = vDate.Trim
         Dim vInstall1 As String = vInstall.Trim
-        Dim vError As String = ""
         Try
             vReg = Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
             If Not IsNothing(vReg) Then
@@ -554,7 +552,7 @@ Friend Class Cls_SQLControl
     End Function
 
     Private Function GetDeskTopOk(ByVal vItem As String, ByVal vItemDesc As String) As Boolean
-        Dim SkipDesktop As Boolean = False
+        Dim bDeskTopOk As Boolean = False
         Try
             Dim pFrmDeskTop As New FrmDeskTop
             With pFrmDeskTop
@@ -566,13 +564,13 @@ Friend Class Cls_SQLControl
                         RaiseEvent SetDeskTopNoPrompt(True)
                     Case System.Windows.Forms.DialogResult.Cancel
                     Case System.Windows.Forms.DialogResult.OK
-                        SkipDesktop = True
+                        bDeskTopOk = True
                     Case System.Windows.Forms.DialogResult.Yes
                         RaiseEvent SetDeskTopNoPrompt(True)
-                        SkipDesktop = True
+                        bDeskTopOk = True
                 End Select
             End With
-            Return SkipDesktop
+            Return bDeskTopOk
         Catch eXc As Exception
             Debug.Print("Error in GetDeskTop Validation " & eXc.Message)
         End Try
@@ -581,7 +579,6 @@ Friend Class Cls_SQLControl
     Public Sub New()
         pBol_Conn = False
         dsFiles = New DataSet
-        pBol_Conn = False
         pCls_Conn = New SqlConnection
     End Sub
 

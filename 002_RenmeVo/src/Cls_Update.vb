@@ -19,12 +19,11 @@ Class Cls_Update
 
 #Region "Get Info"
     Public Function GetWinDrive() As String
-        Dim vPath As String, vDrive As String
+        Dim vPath As String
         vPath = Environment.SystemDirectory
         ' Keeps the first three characters, the drive root, e.g. "C:\Windows\system32" gives
         ' "C:\".
-        vDrive = Mid(vPath, 1, 3)
-        Return vDrive
+        Return Mid(vPath, 1, 3)
     End Function
 
     Public Function GetSystemDate() As DateTime
@@ -38,8 +37,6 @@ Class Cls_Update
 
     Public Function GetESInfo(ByRef vESServer As String, ByRef vESPath As String, ByRef vESDrive As String) As Boolean
         Dim vReg As RegistryKey
-        Dim vExMgr As String, vExPath As String, vExDrive As String
-        Dim vMacRoot As String, vMacConn As String
         Try
             ' Opened read-only; if the key is missing, False is returned before any output
             ' parameter is set.
@@ -82,10 +79,9 @@ Class Cls_Update
         Dim vSR As StreamReader
         Dim vTemp As String, vDir As String
         Dim S As Integer, E As Integer
-        Dim vCnt As Integer
         Try
             'get the config file
-            vDir = Environment.SystemDirectory.ToString
+            vDir = Environment.SystemDirectory
             S = InStr(1, UCase(vDir), "\S", CompareMethod.Binary)
             vDir = Mid(vDir, 1, S - 1)
 
@@ -163,10 +159,6 @@ Class Cls_Update
     ''' Returns 1 on success and 0 on failure, after showing a message box.
     ''' </summary>
     Public Function CreateFile(ByVal sTargetDir As String, ByVal sAttachment() As Byte) As Long
-        Dim cnt As Integer
-
-        cnt = 0
-
         Try
 
             ' sTargetDir is the full file path; FileMode.Create overwrites an existing file.
@@ -188,9 +180,6 @@ Class Cls_Update
     ''' cases return False.
     ''' </summary>
     Public Function CreateFile(ByRef vMsg As String, ByVal sTargetDir As String, ByVal sAttachment() As Byte) As Boolean
-        Dim cnt As Integer
-        Dim vTmp As String
-        cnt = 0
         vMsg = ""
         Try
 

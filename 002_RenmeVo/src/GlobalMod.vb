@@ -60,16 +60,13 @@ Module GlobalMod
     Function CreateShortCut(ByVal sFileName As String, ByVal sShortcutCreate As String, ByRef sErrorMsg As String) As Boolean
         Dim b As Short
         Dim c As Short
-        Dim T1 As String = ""
-        Dim T2 As String = ""
+        Dim sLinkTarget As String = ""
+        Dim sLinkWorkDir As String = ""
 
-        T1 = "" : T2 = ""
         Dim sTargetPath As String = ""
         Dim sWorkingDirectory As String = ""
 
         Try
-            If Not b64Bit Then
-            End If
             If b64Bit Then
                 sTargetPath = g_sWinDrive & "Program Files (x86)\Fenbenex\Temp\" & sFileName
                 sWorkingDirectory = g_sWinDrive & "Program Files (x86)\Fenbenex\Temp"
@@ -84,59 +81,59 @@ Module GlobalMod
             ' the rewritten shortcut.
             File.Copy(sShortcutCreate, sTargetPath, True)
             File.Delete(sShortcutCreate)
-            Dim shortcutClass As IWshRuntimeLibrary.IWshShortcut
-            shortcutClass = New IWshRuntimeLibrary.WshShellClass().CreateShortcut(sTargetPath)
-            Dim shortcutClass2 As IWshRuntimeLibrary.IWshShortcut
-            shortcutClass2 = New IWshRuntimeLibrary.WshShellClass().CreateShortcut(sShortcutCreate)
+            Dim oCopiedShortcut As IWshRuntimeLibrary.IWshShortcut
+            oCopiedShortcut = New IWshRuntimeLibrary.WshShellClass().CreateShortcut(sTargetPath)
+            Dim oShortcut As IWshRuntimeLibrary.IWshShortcut
+            oShortcut = New IWshRuntimeLibrary.WshShellClass().CreateShortcut(sShortcutCreate)
 
-            T1 = shortcutClass.TargetPath
-            T2 = shortcutClass.WorkingDirectory
-            shortcutClass2.TargetPath = ""
-            shortcutClass2.WorkingDirectory = ""
+            sLinkTarget = oCopiedShortcut.TargetPath
+            sLinkWorkDir = oCopiedShortcut.WorkingDirectory
+            oShortcut.TargetPath = ""
+            oShortcut.WorkingDirectory = ""
 
             If b64Bit Then
-                b = InStr(T1.ToUpper, "PROGRAM FILES", CompareMethod.Text)
+                b = InStr(sLinkTarget.ToUpper, "PROGRAM FILES", CompareMethod.Text)
                 If b <> 0 Then
                     ' A path that already contains "(x86)" anywhere is left alone, so running this
                     ' twice never yields "(x86) (x86)".
-                    c = InStr(T1.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
+                    c = InStr(sLinkTarget.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
                     If c = 0 Then
                         ' b + 13 skips the 13 characters of "Program Files". For "C:\Program
                         ' Files\X\a.exe", b = 4, giving "C:\" & "Program Files (x86)" &
                         ' "\X\a.exe". Only the first occurrence is replaced.
-                        T1 = Mid(T1, 1, b - 1) & "Program Files (x86)" & Mid(T1, b + 13, Len(T1))
+                        sLinkTarget = Mid(sLinkTarget, 1, b - 1) & "Program Files (x86)" & Mid(sLinkTarget, b + 13, Len(sLinkTarget))
                     End If
                 End If
-                b = InStr(T2.ToUpper, "PROGRAM FILES", CompareMethod.Text)
+                b = InStr(sLinkWorkDir.ToUpper, "PROGRAM FILES", CompareMethod.Text)
                 If b <> 0 Then
-                    c = InStr(T2.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
+                    c = InStr(sLinkWorkDir.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
                     If c = 0 Then
-                        T2 = Mid(T2, 1, b - 1) & "Program Files (x86)" & Mid(T2, b + 13, Len(T2))
+                        sLinkWorkDir = Mid(sLinkWorkDir, 1, b - 1) & "Program Files (x86)" & Mid(sLinkWorkDir, b + 13, Len(sLinkWorkDir))
                     End If
                 End If
             Else
-                b = InStr(T1.ToUpper, "PROGRAM FILES", CompareMethod.Text)
+                b = InStr(sLinkTarget.ToUpper, "PROGRAM FILES", CompareMethod.Text)
                 If b <> 0 Then
-                    c = InStr(T1.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
+                    c = InStr(sLinkTarget.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
                     If c <> 0 Then
                         ' b + 19 skips the 19 characters of "Program Files (x86)", turning 64-bit
                         ' paths back into plain Program Files paths on 32-bit Windows.
-                        T1 = Mid(T1, 1, b - 1) & "Program Files" & Mid(T1, b + 19, Len(T1))
+                        sLinkTarget = Mid(sLinkTarget, 1, b - 1) & "Program Files" & Mid(sLinkTarget, b + 19, Len(sLinkTarget))
                     End If
                 End If
-                b = InStr(T2.ToUpper, "PROGRAM FILES", CompareMethod.Text)
+                b = InStr(sLinkWorkDir.ToUpper, "PROGRAM FILES", CompareMethod.Text)
                 If b <> 0 Then
-                    c = InStr(T2.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
+                    c = InStr(sLinkWorkDir.ToUpper, "PROGRAM FILES (X86)", CompareMethod.Text)
                     If c <> 0 Then
-                        T2 = Mid(T2, 1, b - 1) & "Program Files" & Mid(T2, b + 19, Len(T2))
+                        sLinkWorkDir = Mid(sLinkWorkDir, 1, b - 1) & "Program Files" & Mid(sLinkWorkDir, b + 19, Len(sLinkWorkDir))
                     End If
                 End If
 
             End If
-            shortcutClass2.TargetPath = T1
-            shortcutClass2.WorkingDirectory = T2
-            shortcutClass2.Save()
-            shortcutClass = Nothing
+            oShortcut.TargetPath = sLinkTarget
+            oShortcut.WorkingDirectory = sLinkWorkDir
+            oShortcut.Save()
+            oCopiedShortcut = Nothing
             CreateShortCut = True
         Catch ex As Exception
             sErrorMsg = System.Reflection.MethodBase.GetCurrentMethod().Name & " - " & ex.Message
@@ -221,7 +218,7 @@ Module GlobalMod
         Dim pAttachmentDateTime As Date
         Dim DTRow() As DataRow
         Dim AttachmentDateTime As String
-        Dim Y As Integer
+        Dim iSize As Integer
 
         AttachmentDateTime = ""
         Dim sDirPath As String = ""
@@ -232,7 +229,7 @@ Module GlobalMod
         Dim pItemCode As String = ""
         Dim bDoShortCut As Boolean = False
         Dim bDoRunTime As Boolean = False
-        Dim sRowItemCode As String = ""
+        Dim sSize As String = ""
         Dim iPosition As Short = 0
 
         Try
@@ -363,17 +360,17 @@ Module GlobalMod
                     pNewRow = dsCreateFiles.Tables(0).NewRow()
                     pNewRow("itemcode") = IIf(Trim(vRow("itemcode").ToString) = "", "", Trim(vRow("itemcode")))
                     Debug.Print(vRow("size").ToString)
-                    Y = vRow("size")
+                    iSize = vRow("size")
                     ' Sizes use decimal units rounded to two places: 2500 becomes "2.5 KB" and
                     ' 1536000 becomes "1.54 MB".
-                    If Y < 1000 Then
-                        sRowItemCode = Y & " B"
-                    ElseIf Y >= 1000 And Y < 1000000 Then
-                        sRowItemCode = Math.Round(Y / 1000, 2).ToString & " KB"
+                    If iSize < 1000 Then
+                        sSize = iSize & " B"
+                    ElseIf iSize >= 1000 And iSize < 1000000 Then
+                        sSize = Math.Round(iSize / 1000, 2).ToString & " KB"
                     Else
-                        sRowItemCode = Math.Round(Y / 1000000, 2).ToString & " MB"
+                        sSize = Math.Round(iSize / 1000000, 2).ToString & " MB"
                     End If
-                    pNewRow("size") = sRowItemCode
+                    pNewRow("size") = sSize
                     pNewRow("targetdir") = sMacPath
                     pNewRow("fileversion") = vRow("fileversion")
                     pNewRow("register") = vRow("register")
@@ -386,15 +383,15 @@ Module GlobalMod
                     pNewRow = dsRuntimes.Tables(0).NewRow()
                     pNewRow("itemcode") = IIf(Trim(vRow("itemcode").ToString) = "", "", Trim(vRow("itemcode")))
                     Debug.Print(vRow("size").ToString)
-                    Y = vRow("size")
-                    If Y < 1000 Then
-                        sRowItemCode = Y & " B"
-                    ElseIf Y >= 1000 And Y < 1000000 Then
-                        sRowItemCode = Math.Round(Y / 1000, 2).ToString & " KB"
+                    iSize = vRow("size")
+                    If iSize < 1000 Then
+                        sSize = iSize & " B"
+                    ElseIf iSize >= 1000 And iSize < 1000000 Then
+                        sSize = Math.Round(iSize / 1000, 2).ToString & " KB"
                     Else
-                        sRowItemCode = Math.Round(Y / 1000000, 2).ToString & " MB"
+                        sSize = Math.Round(iSize / 1000000, 2).ToString & " MB"
                     End If
-                    pNewRow("size") = sRowItemCode
+                    pNewRow("size") = sSize
                     pNewRow("targetdir") = sMacPath
                     pNewRow("fileversion") = vRow("fileversion")
                     pNewRow("register") = vRow("register")
@@ -407,15 +404,15 @@ Module GlobalMod
                     pNewRow = dsShortcuts.Tables(0).NewRow()
                     pNewRow("itemcode") = IIf(Trim(vRow("itemcode").ToString) = "", "", Trim(vRow("itemcode")))
                     Debug.Print(vRow("size").ToString)
-                    Y = vRow("size")
-                    If Y < 1000 Then
-                        sRowItemCode = Y & " B"
-                    ElseIf Y >= 1000 And Y < 1000000 Then
-                        sRowItemCode = Math.Round(Y / 1000, 2).ToString & " KB"
+                    iSize = vRow("size")
+                    If iSize < 1000 Then
+                        sSize = iSize & " B"
+                    ElseIf iSize >= 1000 And iSize < 1000000 Then
+                        sSize = Math.Round(iSize / 1000, 2).ToString & " KB"
                     Else
-                        sRowItemCode = Math.Round(Y / 1000000, 2).ToString & " MB"
+                        sSize = Math.Round(iSize / 1000000, 2).ToString & " MB"
                     End If
-                    pNewRow("size") = sRowItemCode
+                    pNewRow("size") = sSize
                     pNewRow("targetdir") = sMacPath
                     pNewRow("fileversion") = vRow("fileversion")
                     pNewRow("register") = vRow("register")
@@ -660,7 +657,7 @@ Module GlobalMod
     Function UpdateCurrBatch(ByVal vAssortment As String, ByVal vVer As String, _
                             ByVal vBatch As String, ByVal vDate As String, ByVal vInstall As String) As Boolean
 
-        Dim hklm, hkMainCurVer, hkSub As Microsoft.Win32.RegistryKey
+        Dim hkCurVer, hkFenbeNex, hkSub As Microsoft.Win32.RegistryKey
 
         Const cHK_CurVer As String = "CurVer"
 
@@ -669,27 +666,26 @@ Module GlobalMod
         Dim sBatch As String = vBatch.Trim
         Dim sDate As String = vDate.Trim
         Dim sInstall As String = vInstall.Trim
-        Dim T As String = ""
 
         Try
             ' Open HKLM\SOFTWARE\FenbeNex key...
-            hkMainCurVer = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
+            hkFenbeNex = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\FenbeNex", True)
 
-            If Not IsNothing(hkMainCurVer) Then
+            If Not IsNothing(hkFenbeNex) Then
 
                 ' Also open the CurVer sub key...
-                hklm = hkMainCurVer.OpenSubKey(cHK_CurVer, True)
+                hkCurVer = hkFenbeNex.OpenSubKey(cHK_CurVer, True)
 
                 ' CurVer key does not exist, so we must create it
-                If IsNothing(hklm) Then
-                    hklm = hkMainCurVer.CreateSubKey(cHK_CurVer)
+                If IsNothing(hkCurVer) Then
+                    hkCurVer = hkFenbeNex.CreateSubKey(cHK_CurVer)
                 End If
 
                 ' Now see if the sub key exists under CurVer for this assortment. If this key is not present we will be
                 '   adding an entry for this Assortment to the CurVer key in the registry
-                hkSub = hklm.OpenSubKey(sAssortment, True)
+                hkSub = hkCurVer.OpenSubKey(sAssortment, True)
                 If hkSub Is Nothing Then
-                    hkSub = hklm.CreateSubKey(sAssortment)
+                    hkSub = hkCurVer.CreateSubKey(sAssortment)
                 End If
 
                 ' The unnamed default value holds version and batch joined by a dot: "3.0" and
@@ -701,8 +697,8 @@ Module GlobalMod
                 hkSub.SetValue("Installed", sInstall) 'V2.0.0
 
                 hkSub.Close()
-                hklm.Close()
-                hkMainCurVer.Close()
+                hkCurVer.Close()
+                hkFenbeNex.Close()
                 UpdateCurrBatch = True
             End If
 
@@ -963,7 +959,7 @@ Module GlobalMod
         Dim sDrive As String
 
         Try
-            sDrive = System.Environment.SystemDirectory.ToString
+            sDrive = System.Environment.SystemDirectory
             iPos2 = InStr(1, UCase(sDrive), "\S", CompareMethod.Binary)
             sDrive = Mid(sDrive, 1, iPos2 - 1)
             iPos2 = 0 : iPos = 0
@@ -1079,7 +1075,7 @@ Module GlobalMod
         For Each dr In dsFiles.Tables("Files").Rows
             ' The match ignores case and trailing spaces on the stored key. The whole dataset is
             ' rewritten to the XML file after every change.
-            If dr("File").ToString.Trim.ToUpper = sFile.ToString.ToUpper Then
+            If dr("File").ToString.Trim.ToUpper = sFile.ToUpper Then
                 dr("attachmentdatetime") = sAttachmentDateTime
                 dsFiles.WriteXml(g_sFileDataXML)
                 Exit Sub

@@ -27,12 +27,12 @@ Public Class clsNetAPI32
 
         Dim servername As IntPtr = IntPtr.Zero
         Dim bufptr As IntPtr
-        Dim cb As Integer = 100         'cb = current buffer
+        Dim level As Integer = 100         'SERVER_INFO_100
         ' &HFFFFFFFF is -1, which lets the API allocate one buffer for all entries.
         Dim prefmaxlen As Integer = &HFFFFFFFF
         Dim domain As IntPtr = IntPtr.Zero
-        Dim temp As Integer = 0
-        Dim pinteger As IntPtr
+        Dim resume_handle As Integer = 0
+        Dim pEntry As IntPtr
         Dim total_read As Integer
         Dim total_avail As Integer
         Dim intPos As Integer
@@ -50,7 +50,7 @@ Public Class clsNetAPI32
         colSQLServers = New Collection
 
         ' Get the list of servers
-        error_code = NetServerEnum(servername, cb, bufptr, prefmaxlen, total_read, total_avail, SV_TYPE_SQLSERVER, domain, temp)
+        error_code = NetServerEnum(servername, level, bufptr, prefmaxlen, total_read, total_avail, SV_TYPE_SQLSERVER, domain, resume_handle)
 
         ' Check result of method call
         If error_code = ERR_SUCCESS Then
@@ -59,11 +59,11 @@ Public Class clsNetAPI32
 
                 ' Entries are contiguous, one entry size apart: 8 bytes in a 32-bit process and 16
                 ' in a 64-bit one, so entry 2 sits at base + 16 or base + 32.
-                pinteger = New IntPtr(bufptr.ToInt64() + SERVER_INFO_100Size * intPos)
-                ServerInfo = CType(Marshal.PtrToStructure(pinteger, GetType(SERVER_INFO_100)), SERVER_INFO_100)
-                pinteger = ServerInfo.sv100_name
+                pEntry = New IntPtr(bufptr.ToInt64() + SERVER_INFO_100Size * intPos)
+                ServerInfo = CType(Marshal.PtrToStructure(pEntry, GetType(SERVER_INFO_100)), SERVER_INFO_100)
+                pEntry = ServerInfo.sv100_name
 
-                myCollection.Add(Marshal.PtrToStringUni(pinteger))
+                myCollection.Add(Marshal.PtrToStringUni(pEntry))
 
             Next
 

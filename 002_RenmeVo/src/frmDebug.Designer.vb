@@ -170,11 +170,6 @@ Partial Class frmDebug
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents Panel3 As System.Windows.Forms.Panel
-    Friend WithEvents XtraTabControl1 As DevExpress.XtraTab.XtraTabControl
-    Friend WithEvents tpFlags As DevExpress.XtraTab.XtraTabPage
-    Friend WithEvents Panel1 As System.Windows.Forms.Panel
-    Friend WithEvents Panel2 As System.Windows.Forms.Panel
     Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents PanelControl2 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents btnClose As DevExpress.XtraEditors.SimpleButton

@@ -270,15 +270,15 @@ Public Class frmMain
 
     Public Function UpdateClientRenew() As Long
         Dim dsHist As New DataSet
-        Dim pBol_Error As Boolean = False
+        Dim pBol_Ok As Boolean = False
         Dim i As Integer = -1
         Dim pStr_Error As String = ""
         Dim pCls_NetComm As Cls_NetCom = New Cls_NetCom
         Dim bByPassNetCom As Boolean = False
         Dim bBol_New As Boolean = False
         Dim bRegistryChange As Boolean = False
-        Dim pStr_Version As String = ""
-        Dim pStr_Exclude As String = String.Empty
+        Dim pStr_Result As String = ""
+        Dim pStr_ErrMsg As String = String.Empty
         Dim pStr_SQL As String
         Dim pByt_Image() As Byte
 
@@ -287,9 +287,9 @@ Public Class frmMain
             i = i + 1
 
             pStr_SQL = "select top 1 attachment from wsproductupdater where itemcode = 'brinovex.exe' and filetype = 'w'"
-            pByt_Image = GetAttachment(pStr_SQL, pBol_Error, pStr_Exclude)
-            If pBol_Error Then
-                Dim bblErr As Boolean = False
+            pByt_Image = GetAttachment(pStr_SQL, pBol_Ok, pStr_ErrMsg)
+            If pBol_Ok Then
+                Dim bCreated As Boolean = False
                 Dim pStrDestination As String = ""
 
                 If b64Bit Then
@@ -304,14 +304,14 @@ Public Class frmMain
                     End If
                 End If
                 Dim pStr_RtnError As String = ""
-                bblErr = CreateFile(pStr_RtnError, pStrDestination, pByt_Image)
-                If bblErr Then
-                    pStr_Version = "Completed"
+                bCreated = CreateFile(pStr_RtnError, pStrDestination, pByt_Image)
+                If bCreated Then
+                    pStr_Result = "Completed"
                 Else
-                    pStr_Version = "Failed"
+                    pStr_Result = "Failed"
                 End If
             Else
-                XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                XtraMessageBox.Show(pStr_ErrMsg, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
 
         Catch ex As SqlClient.SqlException
@@ -326,7 +326,7 @@ Public Class frmMain
 
     Public Function UpdateClient(ByVal vValidateGac As Boolean, ByVal vDeskTopNoPrompt As Boolean, Optional ByVal vAuto As Integer = 0) As Long
         Dim dsHist As New DataSet
-        Dim pBol_Error As Boolean = False
+        Dim pBol_Ok As Boolean = False
         Dim i As Integer = -1
         Dim pRows As DataRow
         Dim pStr_Error As String = ""
@@ -336,12 +336,12 @@ Public Class frmMain
         Dim bBol_New As Boolean = False
         Dim bRegistryChange As Boolean = False
         Dim pReg As Microsoft.Win32.RegistryKey
-        Dim pStr_Exclude As String = String.Empty
+        Dim pStr_ErrMsg As String = String.Empty
         Dim pByt_Image() As Byte
         Dim pStr_SQL As String
         Dim pStr_Dir As String = ""
         Dim pStr_RtnError As String = "X"
-        Dim bblErr As Boolean = False
+        Dim bCreated As Boolean = False
 
         Try
             InitializeStorageDatasets()
@@ -370,8 +370,8 @@ Public Class frmMain
                     Else
                         pStr_SQL = "select attachment from wsproductupdater where itemcode = '" & pRows("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & pRows("filetype").ToString.Trim.Replace("'", "''") & "') and release = 'Prog'"
                     End If
-                    pByt_Image = GetAttachment(pStr_SQL, pBol_Error, pStr_Exclude)
-                    If pBol_Error Then
+                    pByt_Image = GetAttachment(pStr_SQL, pBol_Ok, pStr_ErrMsg)
+                    If pBol_Ok Then
                         pStr_Dir = pRows("targetdir").ToString.Trim
 
                         SetTargetDir(pStr_Dir)
@@ -382,7 +382,7 @@ Public Class frmMain
                         End If
                         pStr_RtnError = "X"
                         While pStr_RtnError.Length > 0
-                            bblErr = CreateFile(pStr_RtnError, pStr_Dir & "\" & pRows("itemcode").ToString.Trim, pByt_Image)
+                            bCreated = CreateFile(pStr_RtnError, pStr_Dir & "\" & pRows("itemcode").ToString.Trim, pByt_Image)
                             If pStr_RtnError.Length > 0 Then
                                 If XtraMessageBox.Show(pStr_RtnError, "Fenbenex Client updater", MessageBoxButtons.RetryCancel, MessageBoxIcon.Question) = DialogResult.Cancel Then
                                     pStr_RtnError = ""
@@ -391,13 +391,13 @@ Public Class frmMain
                                 End If
                             End If
                         End While
-                        If bblErr Then
+                        If bCreated Then
                             pStr_Status = "Completed"
                         Else
                             pStr_Status = "Failed"
                         End If
 
-                        If bblErr Then
+                        If bCreated Then
                             If pRows("register") = "1" Or pRows("register") = "3" Or pRows("register") = "4" Or pRows("register") = "5" Then
                                 rw = dsRegisterDLL.Tables(0).NewRow
                                 rw("FileName") = pStr_Dir & "\" & pRows("itemcode").ToString
@@ -418,16 +418,16 @@ Public Class frmMain
                                 dsFonts.Tables(0).Rows.Add(rw)
                             Else
                                 If pRows("filetype").ToString() = "S" Or pRows("filetype").ToString = "M" Then
-                                    bBol_New = CreateShortCut(pRows("itemcode").ToString.Trim, pStr_Dir & "\" & pRows("itemcode").ToString.Trim, pStr_Exclude)
+                                    bBol_New = CreateShortCut(pRows("itemcode").ToString.Trim, pStr_Dir & "\" & pRows("itemcode").ToString.Trim, pStr_ErrMsg)
                                     If Not bBol_New Then
-                                        XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                        XtraMessageBox.Show(pStr_ErrMsg, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                     End If
                                 End If
                                 SetFileDateTime(pRows("contract").ToString.Trim & pRows("itemcode").ToString.Trim & pRows("filetype").ToString.Trim, pRows("fileversion").ToString.Trim)
                             End If
                         End If
                     Else
-                        XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        XtraMessageBox.Show(pStr_ErrMsg, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
                 Else
                     RaiseEvent ProcessingFile(pRows("itemcode"), i, "Item Not Selected")
@@ -478,15 +478,15 @@ Public Class frmMain
             Next
 
             pStr_SQL = "select attachment from wsproductupdater where itemcode = 'Interop.IWshRuntimeLibrary.dll' and filetype = 'w'"
-            pByt_Image = GetAttachment(pStr_SQL, pBol_Error, pStr_Exclude)
-            If Not pBol_Error Then
-                XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            pByt_Image = GetAttachment(pStr_SQL, pBol_Ok, pStr_ErrMsg)
+            If Not pBol_Ok Then
+                XtraMessageBox.Show(pStr_ErrMsg, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
             pStr_Dir = Application.StartupPath
             ' A failed download writes nothing.
-            pStr_RtnError = If(pBol_Error, "X", "")
+            pStr_RtnError = If(pBol_Ok, "X", "")
             Do While pStr_RtnError.Length > 0
-                bblErr = CreateFile(pStr_RtnError, pStr_Dir & "\" & "Interop.IWshRuntimeLibrary.dll", pByt_Image)
+                bCreated = CreateFile(pStr_RtnError, pStr_Dir & "\" & "Interop.IWshRuntimeLibrary.dll", pByt_Image)
                 If pStr_RtnError.Length > 0 Then
                     If XtraMessageBox.Show(pStr_RtnError, "Fenbenex Client updater", MessageBoxButtons.RetryCancel, MessageBoxIcon.Question) = DialogResult.Cancel Then
                         pStr_RtnError = ""
@@ -503,9 +503,9 @@ Public Class frmMain
                 bwUpdate.ReportProgress(3000 + iLoop)
                 pStr_SQL = "select attachment from wsproductupdater where itemcode = '" & rw("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & rw("filetype").ToString.Trim.Replace("'", "''") & "')"
 
-                pByt_Image = GetAttachment(pStr_SQL, pBol_Error, pStr_Exclude)
-                If Not pBol_Error Then
-                    XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                pByt_Image = GetAttachment(pStr_SQL, pBol_Ok, pStr_ErrMsg)
+                If Not pBol_Ok Then
+                    XtraMessageBox.Show(pStr_ErrMsg, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
 
                 pStr_Dir = rw("targetdir").ToString.Trim
@@ -515,9 +515,9 @@ Public Class frmMain
                     'Create the directory structure
                     Directory.CreateDirectory(pStr_Dir)
                 End If
-                pStr_RtnError = If(pBol_Error, "X", "")
+                pStr_RtnError = If(pBol_Ok, "X", "")
                 While pStr_RtnError.Length > 0
-                    bblErr = CreateFile(pStr_RtnError, pStr_Dir & "\" & rw("itemcode").ToString.Trim, pByt_Image)
+                    bCreated = CreateFile(pStr_RtnError, pStr_Dir & "\" & rw("itemcode").ToString.Trim, pByt_Image)
                     If pStr_RtnError.Length > 0 Then
                         If XtraMessageBox.Show(pStr_RtnError, "FenbeNex Client Updater", MessageBoxButtons.RetryCancel, MessageBoxIcon.Question) = DialogResult.Cancel Then
                             pStr_RtnError = ""
@@ -527,9 +527,9 @@ Public Class frmMain
                     End If
                 End While
 
-                bBol_New = CreateShortCut(rw("itemcode").ToString.Trim, pStr_Dir & "\" & rw("itemcode").ToString.Trim, pStr_Exclude)
+                bBol_New = CreateShortCut(rw("itemcode").ToString.Trim, pStr_Dir & "\" & rw("itemcode").ToString.Trim, pStr_ErrMsg)
                 If Not bBol_New Then
-                    XtraMessageBox.Show(pStr_Exclude, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    XtraMessageBox.Show(pStr_ErrMsg, "FenbeNex Client Updater", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
                 iLoop = iLoop + 1
             Next
@@ -1018,7 +1018,6 @@ Public Class frmMain
 
             'Common application data directory: C:\Documents and Settings\All Users\Application Data\Fenbenex\Updater
             Dim pStrDir As String = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-            Dim pInf As DirectoryInfo = New DirectoryInfo(pStrDir)
             g_sAppDataDir = pStrDir & "\Fenbenex\Updater"
             g_sFileDataXML = g_sAppDataDir & "\Files.xml"
 
@@ -1180,10 +1179,6 @@ Public Class frmMain
                 Application.Exit()
                 Exit Function
             End If
-
-            Dim mbmousesAdded As Boolean = False
-
-            mbmousesAdded = True
 
             pInt_FunctionPoint = 70
             If m_bDebug Then
@@ -1541,7 +1536,7 @@ Public Class frmMain
     End Sub
 
     Private Sub bwCheckFiles_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles bwCheckFiles.ProgressChanged
-        Dim bbool As Boolean = False
+        Dim bInstallRuntimes As Boolean = False
         Try
             pnUpdate.Visible = False
 
@@ -1571,8 +1566,8 @@ Public Class frmMain
                 SetCount(0)
 
                 If dsRuntimes.Tables(0).Rows.Count > 0 Then
-                    bbool = XtraMessageBox.Show("There are no files to update." & vbCrLf & vbCrLf & "There are runtime files that need to be updated. Would you like to install the runtimes?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes
-                    If bbool Then
+                    bInstallRuntimes = XtraMessageBox.Show("There are no files to update." & vbCrLf & vbCrLf & "There are runtime files that need to be updated. Would you like to install the runtimes?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes
+                    If bInstallRuntimes Then
                         Dim frm As New frmLaunchRuntimes
                         frm.dsEXE = dsRuntimes
                         frm.ShowDialog()

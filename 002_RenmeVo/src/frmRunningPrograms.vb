@@ -31,21 +31,21 @@ Public Class frmRunningPrograms
 
                 If aProcess.Length > 0 Then
                     Dim currentProcess As Process
-                    Dim iRow As DataRow
+                    Dim drNew As DataRow
                     ' Only the first matching process is listed, so each item gives at most one
                     ' row.
                     currentProcess = aProcess(0)
-                    iRow = dtPrograms.NewRow
-                    iRow("Program") = currentProcess.ProcessName
+                    drNew = dtPrograms.NewRow
+                    drNew("Program") = currentProcess.ProcessName
                     If Not String.IsNullOrEmpty(currentProcess.MainWindowTitle.Trim) Then
                         sDescription = currentProcess.MainWindowTitle.Trim
                     Else
                         sDescription = currentProcess.ProcessName
                     End If
-                    iRow("Description") = sDescription
+                    drNew("Description") = sDescription
 
                     ' add the row to the table.
-                    dtPrograms.Rows.Add(iRow)
+                    dtPrograms.Rows.Add(drNew)
                 End If
 
             End If

@@ -136,7 +136,6 @@ Partial Class frmSQLConnect
 
     End Sub
     Friend WithEvents cmbServers As DevExpress.XtraEditors.ComboBoxEdit
-    Friend WithEvents PictureEdit1 As DevExpress.XtraEditors.PictureEdit
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents Label2 As System.Windows.Forms.Label

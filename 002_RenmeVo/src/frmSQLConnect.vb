@@ -93,7 +93,7 @@ Public Class frmSQLConnect
             ds.ReadXml(sStartupFile)
             For Each r As DataRow In ds.Tables("CompanyServers").Rows
                 If r("Server") = sServer Then
-                    AddDirectorySecurity(sStartupFile)
+                    AddFileSecurity(sStartupFile)
                     Exit Sub
                 End If
             Next
@@ -121,11 +121,11 @@ Public Class frmSQLConnect
         End If
 
         ds.WriteXml(sStartupFile, XmlWriteMode.WriteSchema)
-        AddDirectorySecurity(sStartupFile)
+        AddFileSecurity(sStartupFile)
 
     End Sub
 
-    Public Sub AddDirectorySecurity(ByVal sFile As String)
+    Public Sub AddFileSecurity(ByVal sFile As String)
         Dim fi As New FileInfo(sFile)
         Dim fs As New FileSecurity(sFile, AccessControlSections.All)
         fs.SetAccessRule(New FileSystemAccessRule("Users", FileSystemRights.FullControl, AccessControlType.Allow))

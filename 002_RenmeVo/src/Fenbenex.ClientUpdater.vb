@@ -7,7 +7,7 @@ Public Class frmClientUpdater
     Private Const CMASTERDB As String = "Master"
     Private bUpdate As Boolean = False
     Private StargetDir As String
-    Private sEpStr_Server As String = ""
+    Private sESServer As String = ""
     Private sESDrive As String = ""
     Private sESPath As String = ""
     Private sProgServer As String = ""
@@ -50,7 +50,6 @@ Public Class frmClientUpdater
         Dim sUser As String = Environment.UserName
         Dim sSqlString As String
         Dim sErr As String = ""
-        Dim a_DateTime As DateTime
         Dim bEnterprise As Boolean
         Dim bProgression As Boolean
 
@@ -69,25 +68,25 @@ Public Class frmClientUpdater
             If UBound(strArgs) > 0 Then
                 For i = 1 To UBound(strArgs)
 
-                    If strArgs.GetValue(i).ToString.ToUpper = "E" Then
+                    If strArgs(i).ToUpper = "E" Then
                         pInt_Auto = 1
                         Exit For
                     End If
 
-                    If strArgs.GetValue(i).ToString.ToUpper = "P" Then
+                    If strArgs(i).ToUpper = "P" Then
                         pInt_Auto = 2
                         Exit For
                     End If
-                    If strArgs.GetValue(i).ToString.ToUpper = "ALL" Then
+                    If strArgs(i).ToUpper = "ALL" Then
                         pInt_Auto = -1
                         Exit For
                     End If
-                    If strArgs.GetValue(i).ToString.ToUpper = "DEBUG" Then
+                    If strArgs(i).ToUpper = "DEBUG" Then
                         pInt_Auto = 0
                         pBol_Debug = True
                         Exit For
                     End If
-                    If strArgs.GetValue(i).ToString.ToUpper = "?" Then
+                    If strArgs(i).ToUpper = "?" Then
                         pInt_Auto = 3
                         Exit For
                     End If
@@ -109,7 +108,6 @@ Public Class frmClientUpdater
 
             pCls_Update = New Cls_Update
             pCls_Sql = New Cls_SQLControl
-            a_DateTime = pCls_Update.GetSystemDate()
             pStr_WinDrive = pCls_Update.GetWinDrive
             iStep = 2
             If pBol_Debug Then
@@ -123,7 +121,7 @@ Public Class frmClientUpdater
                 pCls_Update.SetDebug(pDB_Writer)
             End If
             iStep = 3
-            bEnterprise = pCls_Update.GetESInfo(sEpStr_Server, sESPath, sESDrive)
+            bEnterprise = pCls_Update.GetESInfo(sESServer, sESPath, sESDrive)
             iStep = 4
             bProgression = pCls_Update.GetProgressionInfo(sProgServer, sProgPath, sProgDrive)
 
@@ -131,7 +129,7 @@ Public Class frmClientUpdater
             If pBol_Debug Then
                 With Me.pDB_Writer
                     If bEnterprise Then
-                        .WriteLine("ES   Sevr  : " & sEpStr_Server)
+                        .WriteLine("ES   Sevr  : " & sESServer)
                         .WriteLine("ES   Path  : " & sESPath)
                         .WriteLine("ES   Drive : " & sESDrive)
                     End If
@@ -207,7 +205,7 @@ Public Class frmClientUpdater
             Else
 
                 If sMacVersion = "ES" Then
-                    pStr_Server = sEpStr_Server
+                    pStr_Server = sESServer
                     sPath = sESPath
                 ElseIf sMacVersion = "Progression" Then
                     pStr_Server = sProgServer
@@ -455,14 +453,14 @@ Public Class frmClientUpdater
     ''' Needs Tables(0) with itemcode, fileversion, register, filetype and Contract columns. Rows
     ''' are added in table order, which the item numbers in ProcessingFile index into.
     ''' </summary>
-    Public Sub AddRowToList(ByRef vsUpdate As DataSet)
+    Public Sub AddRowToList(ByRef vdsUpdate As DataSet)
         Dim sFileType As String = "WorkStation"
         Dim lvItem As ListViewItem
         Dim drUpdate As DataRow
         Dim adt_tmpDate As DateTime
         Try
 
-            For Each drUpdate In vsUpdate.Tables(0).Rows
+            For Each drUpdate In vdsUpdate.Tables(0).Rows
                 lvItem = New ListViewItem(drUpdate.Item("itemcode").ToString)
                 ' fileversion must convert to DateTime, and only its date part is shown.
                 adt_tmpDate = drUpdate.Item("fileversion")
@@ -515,18 +513,18 @@ Public Class frmClientUpdater
     ''' </summary>
     Private Function LaunchClientUpdater(ByVal sServer As String, ByRef sRtnErrMsg As String) As Integer
         Dim sConnectionString As String = ""
-        Dim sPath As String = pStr_WinDrive & "Program Files\FenbeNex\Client Updater\BrinoVex.exe"
+        Dim sExePath As String = pStr_WinDrive & "Program Files\FenbeNex\Client Updater\BrinoVex.exe"
         Try
 
             sConnectionString = "data source=" & sServer & ";initial catalog=" & CLOCKSDB & ";integrated security=SSPI;POOLING=FALSE"
-            If System.IO.File.Exists(sPath) = False Then
-                sRtnErrMsg = "LaunchClientUpdater:" & sPath & " :Not found" & vbCrLf & "You may have to run fenbenex product updater to get this file into the database"
+            If System.IO.File.Exists(sExePath) = False Then
+                sRtnErrMsg = "LaunchClientUpdater:" & sExePath & " :Not found" & vbCrLf & "You may have to run fenbenex product updater to get this file into the database"
                 Return -1
             End If
-            System.Diagnostics.Process.Start(sPath, sConnectionString)
+            System.Diagnostics.Process.Start(sExePath, sConnectionString)
 
         Catch exp As Exception
-            sRtnErrMsg = "LaunchClientUpdateRenew:" & sPath & ":" & exp.Message
+            sRtnErrMsg = "LaunchClientUpdateRenew:" & sExePath & ":" & exp.Message
             Return -1
         End Try
     End Function
@@ -548,11 +546,6 @@ Public Class frmClientUpdater
             If pInt_Auto < 1 Then
                 LblStatus.Text = "Update Complete"
                 MsgBox("Successfully updated the workstation", MsgBoxStyle.Information, "FenbeNex Client Updater")
-            End If
-
-            If pBol_Debug Then
-                With pDB_Writer
-                End With
             End If
         End If
 

@@ -18,7 +18,7 @@ Public Class clsSilent
             Dim sSource As String = Me.ToString
             Try
                 If Not System.Diagnostics.EventLog.SourceExists(Me.ToString) Then
-                    System.Diagnostics.EventLog.CreateEventSource(Me.ToString.ToString, "Application")
+                    System.Diagnostics.EventLog.CreateEventSource(Me.ToString, "Application")
                 End If
             Catch ex As Exception
                 ' Making a source needs administrator rights; without them the entries go under
@@ -98,7 +98,6 @@ Public Class clsSilent
 
             InitializeFileSettings()
             Dim sAppDataPath As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData)
-            Dim oFilesystem = New IO.DirectoryInfo(sAppDataPath)
 
             g_sAppDataDir = sAppDataPath + "\Fenbenex\Updater"
             g_sFileDataXML = g_sAppDataDir & "\Files.xml"
@@ -125,7 +124,7 @@ Public Class clsSilent
             m_sErrorBuffer = sMessage & vbCrLf
 
             iReturnCode = DetermineExclusionClientRenew(sConn, sExclusionSQL, sResults)
-            sMessage = "[DEBUG] Determine Exclusion for BrinoVex: (" & CShort(iReturnCode) & ")" & vbCrLf &
+            sMessage = "[DEBUG] Determine Exclusion for BrinoVex: (" & iReturnCode & ")" & vbCrLf &
                "SQL: " & sExclusionSQL & vbCrLf &
                "Error: " & sResults
             Logger.WriteEntry(sMessage)
@@ -176,7 +175,7 @@ Public Class clsSilent
             End If
 
             sMessage = "Client Updater finished." & vbCrLf &
-                       "Exit code: [" & CShort(iReturnCode) & "]"
+                       "Exit code: [" & iReturnCode & "]"
             Logger.WriteEntry(sMessage)
             m_sErrorBuffer &= sMessage & vbCrLf
 
@@ -230,15 +229,14 @@ Public Class clsSilent
         '              2 - SQL failure
         '=======================================================
         Dim abFileAttachment() As [Byte] = Nothing
-        Dim dsupgrade As New DataSet
         Dim drGac As DataRow
         Dim drFont As DataRow
         Dim drShort As DataRow
         Dim iMainCount As Integer = -1
-        Dim sCommonAppPath As String = ""
-        Dim sOutFile As String = "X"
+        Dim sTargetDir As String = ""
+        Dim sResultMsg As String = "X"
         Dim sAttachmentSQL As String = ""
-        Dim sSourceFile As String = ""
+        Dim sStartupPath As String = ""
         Dim sMessage As String = ""
         Dim iCounter As Integer = 0
         Dim bGot As Boolean = False
@@ -272,15 +270,15 @@ Public Class clsSilent
                 End If
 
                 If (bExecNow) Then
-                    Dim sReadWhere As String = ""
+                    Dim sReadSQL As String = ""
 
                     ' ** Get the attachment from sqlservr.
                     If (g_sMacVersion = "ES") Then
-                        sReadWhere = "select attachment from wsproductupdater where itemcode = '" & drCreateFiles("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & drCreateFiles("filetype").ToString.Trim.Replace("'", "''") & "') and release = 'ES'"
+                        sReadSQL = "select attachment from wsproductupdater where itemcode = '" & drCreateFiles("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & drCreateFiles("filetype").ToString.Trim.Replace("'", "''") & "') and release = 'ES'"
                     Else
-                        sReadWhere = "select attachment from wsproductupdater where itemcode = '" & drCreateFiles("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & drCreateFiles("filetype").ToString.Trim.Replace("'", "''") & "') and release = 'Prog'"
+                        sReadSQL = "select attachment from wsproductupdater where itemcode = '" & drCreateFiles("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & drCreateFiles("filetype").ToString.Trim.Replace("'", "''") & "') and release = 'Prog'"
                     End If
-                    abFileAttachment = GetAttachment(sReadWhere, bGot, sErrorBuffer)
+                    abFileAttachment = GetAttachment(sReadSQL, bGot, sErrorBuffer)
 
                     sMessage = "DEBUG: file [" & iCounter & "] item [" & drCreateFiles("itemcode") & "] has attachment [" & IsArray(abFileAttachment).ToString & "]."
                     Logger.WriteEntry(sMessage)
@@ -289,24 +287,24 @@ Public Class clsSilent
                     ' ** Got the record. Now create the file.
                     If IsArray(abFileAttachment) Then
                         If bGot Then
-                            sCommonAppPath = drCreateFiles("targetdir").ToString.Trim
-                            Call SetTargetDir(sCommonAppPath)
+                            sTargetDir = drCreateFiles("targetdir").ToString.Trim
+                            Call SetTargetDir(sTargetDir)
 
                             ' ** Create the needed directory to TargetDir.
-                            If Not System.IO.Directory.Exists(sCommonAppPath) Then
-                                System.IO.Directory.CreateDirectory(sCommonAppPath)
+                            If Not System.IO.Directory.Exists(sTargetDir) Then
+                                System.IO.Directory.CreateDirectory(sTargetDir)
                             End If
 
                             ' ** Initailize for creating the file/directory.
-                            sOutFile = "X"
-                            Do While Not sOutFile.Length = 0
+                            sResultMsg = "X"
+                            Do While Not sResultMsg.Length = 0
                                 ' ** Create the file into the targetdir from Macola, and startup the next command.
-                                bRtnVal = CreateFile(sOutFile, sCommonAppPath & "\" & drCreateFiles("itemcode").ToString.Trim, abFileAttachment)
-                                If sOutFile.Length > 0 Then
-                                    sMessage = "Files - CreateFile: " & sOutFile
+                                bRtnVal = CreateFile(sResultMsg, sTargetDir & "\" & drCreateFiles("itemcode").ToString.Trim, abFileAttachment)
+                                If sResultMsg.Length > 0 Then
+                                    sMessage = "Files - CreateFile: " & sResultMsg
                                     Logger.WriteEntry(sMessage)
                                     vErrorBuffer &= sMessage & vbCrLf
-                                    sOutFile = ""
+                                    sResultMsg = ""
                                 End If
                             Loop
 
@@ -320,7 +318,7 @@ Public Class clsSilent
                                 ' ** Create 'dsRegisterDLL' DataSet.
                                 If (drCreateFiles("register") = "1") Or (drCreateFiles("register") = "3") Or (drCreateFiles("register") = "4") Or (drCreateFiles("register") = "5") Then
                                     drGac = dsRegisterDLL.Tables(0).NewRow
-                                    drGac("FileName") = sCommonAppPath + "\" + drCreateFiles("itemcode").ToString '-- Contains full path of DLL '
+                                    drGac("FileName") = sTargetDir + "\" + drCreateFiles("itemcode").ToString '-- Contains full path of DLL '
                                     drGac("Register") = drCreateFiles("Register")
                                     drGac("item") = drCreateFiles("itemcode").ToString.Trim
                                     drGac("filelocation") = drCreateFiles("filetype").ToString.Trim
@@ -330,7 +328,7 @@ Public Class clsSilent
                                 ElseIf (drCreateFiles("filetype").ToString.Trim = "f") Then
                                     'This will contain full path and file type '--> .ttf, .otf or .ttc 
                                     drFont = dsFonts.Tables(0).NewRow
-                                    drFont("FileName") = sCommonAppPath + "\" + drCreateFiles("itemcode").ToString
+                                    drFont("FileName") = sTargetDir + "\" + drCreateFiles("itemcode").ToString
                                     drFont("Name") = Mid(drCreateFiles("itemcode"), 1, Len(drCreateFiles("item")) - 4)
                                     drFont("item") = drCreateFiles("itemcode").ToString
                                     drFont("filelocation") = drCreateFiles("filetype").ToString.Trim
@@ -340,7 +338,7 @@ Public Class clsSilent
                                 Else
                                     If (drCreateFiles("filetype").ToString = "S") Or (drCreateFiles("filetype").ToString = "M") Then
                                         'Create Shortcut Now
-                                        bShortcutCreated = CreateShortCut(drCreateFiles("itemcode").ToString.Trim, sCommonAppPath & "\" & drCreateFiles("itemcode").ToString.Trim, sErrorBuffer)
+                                        bShortcutCreated = CreateShortCut(drCreateFiles("itemcode").ToString.Trim, sTargetDir & "\" & drCreateFiles("itemcode").ToString.Trim, sErrorBuffer)
                                         If (Not bShortcutCreated) Then
                                             Logger.WriteEntry(sErrorBuffer)
                                             vErrorBuffer &= sErrorBuffer & vbCrLf
@@ -396,13 +394,13 @@ Public Class clsSilent
                             .FenbeNexNetFolder = "Program Files\FenbeNex\Bin"
                         End If
 
-                        If (.IsAvailable(3, sOutFile) = False) Then
-                            sMessage = "<.Net Install Not found problem>: " & sOutFile
+                        If (.IsAvailable(3, sResultMsg) = False) Then
+                            sMessage = "<.Net Install Not found problem>: " & sResultMsg
                             Logger.WriteEntry(sMessage)
                             vErrorBuffer &= sMessage & vbCrLf
                         Else
-                            If .ProcessFile(Val(drRegisterDLL("Register")), drRegisterDLL("filename").ToString.Trim, vValidateGac, sOutFile) = False Then
-                                sMessage = "<.Net Install and Register problem>: " & sOutFile
+                            If .ProcessFile(Val(drRegisterDLL("Register")), drRegisterDLL("filename").ToString.Trim, vValidateGac, sResultMsg) = False Then
+                                sMessage = "<.Net Install and Register problem>: " & sResultMsg
                                 Logger.WriteEntry(sMessage)
                                 vErrorBuffer &= sMessage & vbCrLf
                             Else
@@ -432,28 +430,28 @@ Public Class clsSilent
                 Logger.WriteEntry(sErrorBuffer)
                 vErrorBuffer &= sErrorBuffer & vbCrLf
             End If
-            sSourceFile = Application.StartupPath
+            sStartupPath = Application.StartupPath
             ' A failed download writes nothing.
-            sOutFile = If(bGot, "X", "")
-            Do While Not sOutFile.Length = 0
+            sResultMsg = If(bGot, "X", "")
+            Do While Not sResultMsg.Length = 0
                 '-- Create the file into the targetdir from Macola, and startup the next command '
-                bRtnVal = CreateFile(sOutFile, sSourceFile & "\Interop.IWshRuntimeLibrary.dll", abFileAttachment)
-                If sOutFile.Length > 0 Then
-                    sMessage = "Fonts - CreateFile: " & sOutFile
+                bRtnVal = CreateFile(sResultMsg, sStartupPath & "\Interop.IWshRuntimeLibrary.dll", abFileAttachment)
+                If sResultMsg.Length > 0 Then
+                    sMessage = "Fonts - CreateFile: " & sResultMsg
                     Logger.WriteEntry(sMessage)
                     vErrorBuffer &= sMessage & vbCrLf
-                    sOutFile = ""
+                    sResultMsg = ""
                 End If
             Loop
 
             iCounter = 1
             For Each drShort In dsShortcuts.Tables(0).Rows
-                Dim sStartupDir As String = ""
+                Dim sStartMenuDir As String = ""
                 Dim sLnkTargetDir As String = ""
 
-                sStartupDir = GetCommonStartMenuFolder()
+                sStartMenuDir = GetCommonStartMenuFolder()
                 sLnkTargetDir = drShort("targetdir").ToString.Trim
-                If (Not sLnkTargetDir.Contains(":\")) Then sLnkTargetDir = sStartupDir & drShort("targetdir").ToString.Trim
+                If (Not sLnkTargetDir.Contains(":\")) Then sLnkTargetDir = sStartMenuDir & drShort("targetdir").ToString.Trim
 
                 sAttachmentSQL = "select attachment from wsproductupdater where itemcode = '" & drShort("itemcode").ToString.Replace("'", "''") & "' and (filetype = '" & drShort("filetype").ToString.Trim.Replace("'", "''") & "')"
                 abFileAttachment = GetAttachment(sAttachmentSQL, bGot, sErrorBuffer)
@@ -463,7 +461,7 @@ Public Class clsSilent
                 End If
 
                 sMessage = "Updating shortcuts [" & iCounter & "] of [" & dsShortcuts.Tables(0).Rows.Count & "]" & vbCrLf &
-                           "Base directory: " & sStartupDir & vbCrLf & "Target directory: " & sLnkTargetDir
+                           "Base directory: " & sStartMenuDir & vbCrLf & "Target directory: " & sLnkTargetDir
                 Logger.WriteEntry(sMessage)
                 vErrorBuffer &= sMessage & vbCrLf
                 If (Not String.IsNullOrEmpty(sLnkTargetDir)) Then
@@ -475,15 +473,15 @@ Public Class clsSilent
                     End If
 
                     ' A failed download writes nothing.
-                    sOutFile = If(bGot, "X", "")
-                    Do While Not sOutFile.Length = 0
+                    sResultMsg = If(bGot, "X", "")
+                    Do While Not sResultMsg.Length = 0
                         '-- Create the file into the targetdir from Macola, and startup the next command '
-                        bRtnVal = CreateFile(sOutFile, sLnkTargetDir & "\" & drShort("itemcode").ToString.Trim, abFileAttachment)
-                        If sOutFile.Length > 0 Then
-                            sMessage = "Error: " & sOutFile
+                        bRtnVal = CreateFile(sResultMsg, sLnkTargetDir & "\" & drShort("itemcode").ToString.Trim, abFileAttachment)
+                        If sResultMsg.Length > 0 Then
+                            sMessage = "Error: " & sResultMsg
                             Logger.WriteEntry(sMessage)
                             vErrorBuffer &= sMessage & vbCrLf
-                            sOutFile = ""
+                            sResultMsg = ""
                         End If
                     Loop
 
@@ -552,7 +550,7 @@ Public Class clsSilent
         Dim sRet As String = String.Empty
         Try
             Dim sb As New System.Text.StringBuilder(300)
-            If SHGetFolderPath(IntPtr.Zero, &H16S, System.IntPtr.Zero, 0, sb) <> 0 Then
+            If SHGetFolderPath(IntPtr.Zero, &H16, System.IntPtr.Zero, 0, sb) <> 0 Then
                 sRet = ""
             Else
                 sRet = sb.ToString()

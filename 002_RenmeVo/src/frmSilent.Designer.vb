@@ -20,7 +20,7 @@ Partial Class frmSilent
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.bwUpdate = New System.ComponentModel.BackgroundWorker
-        Me.txtStatus = New DevExpress.XtraEditors.LabelControl
+        Me.lblStatus = New DevExpress.XtraEditors.LabelControl
         Me.ProgressBarControl1 = New DevExpress.XtraEditors.ProgressBarControl
         CType(Me.ProgressBarControl1.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
@@ -30,13 +30,13 @@ Partial Class frmSilent
         Me.bwUpdate.WorkerReportsProgress = True
         Me.bwUpdate.WorkerSupportsCancellation = True
         '
-        'txtStatus
+        'lblStatus
         '
-        Me.txtStatus.Location = New System.Drawing.Point(12, 12)
-        Me.txtStatus.Name = "txtStatus"
-        Me.txtStatus.Size = New System.Drawing.Size(98, 13)
-        Me.txtStatus.TabIndex = 0
-        Me.txtStatus.Text = "Checking For Files..."
+        Me.lblStatus.Location = New System.Drawing.Point(12, 12)
+        Me.lblStatus.Name = "lblStatus"
+        Me.lblStatus.Size = New System.Drawing.Size(98, 13)
+        Me.lblStatus.TabIndex = 0
+        Me.lblStatus.Text = "Checking For Files..."
         '
         'ProgressBarControl1
         '
@@ -52,7 +52,7 @@ Partial Class frmSilent
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(233, 60)
         Me.Controls.Add(Me.ProgressBarControl1)
-        Me.Controls.Add(Me.txtStatus)
+        Me.Controls.Add(Me.lblStatus)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.LookAndFeel.SkinName = "FenbeNexBlue"
         Me.Name = "frmSilent"
@@ -65,6 +65,6 @@ Partial Class frmSilent
 
     End Sub
     Friend WithEvents bwUpdate As System.ComponentModel.BackgroundWorker
-    Friend WithEvents txtStatus As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblStatus As DevExpress.XtraEditors.LabelControl
     Friend WithEvents ProgressBarControl1 As DevExpress.XtraEditors.ProgressBarControl
 End Class

@@ -8,7 +8,7 @@ Public Class frmSilent
     End Sub
 
     Private Sub frmSilent_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        txtStatus.Text = "Checking For Files..."
+        lblStatus.Text = "Checking For Files..."
         ' Starting the worker in Shown lets the window paint before the check runs. DoWork runs
         ' off the UI thread, so results come back only through ReportProgress.
         bwUpdate.RunWorkerAsync()
@@ -29,20 +29,20 @@ Public Class frmSilent
         Dim bProgRtn As Boolean = False
         Dim sServerName As String = ""
         Dim sESPath As String = ""
-        Dim sESDefPath As String = ""
+        Dim sESDrive As String = ""
         Dim sESRptPath As String = ""
+        Dim sProgServer As String = ""
         Dim sProgPath As String = ""
-        Dim sProgDBPath As String = ""
-        Dim sProgK3Path As String = ""
+        Dim sProgDrive As String = ""
         Dim sUserName As String = Environment.UserName
-        Dim iConnDBNum As Int16 = 0
+        Dim iReturnCode As Int16 = 0
 
         Try
-            bESRtn = GetESInfo(sServerName, sESPath, sESDefPath, "")
+            bESRtn = GetESInfo(sServerName, sESPath, sESDrive, "")
             ' Progression is looked up only when no ES install is found. "Prog" is set even if
             ' that lookup also fails.
             If bESRtn = False Then
-                bProgRtn = GetProgressionInfo(sProgPath, sProgDBPath, sProgK3Path, "")
+                bProgRtn = GetProgressionInfo(sProgServer, sProgPath, sProgDrive, "")
             End If
             If bESRtn = True Then
                 g_sMacVersion = "ES"
@@ -84,7 +84,6 @@ Public Class frmSilent
             InitializeFileSettings()
 
             Dim sAppDataLoc As String = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim dir As New DirectoryInfo(sAppDataLoc)
 
             g_sAppDataDir = sAppDataLoc & "\Fenbenex\Updater"
             '*** put the dataset into xml file.
@@ -104,10 +103,10 @@ Public Class frmSilent
             iRowCnt2 = 0 'set the count for downloading the file again.
 
 
-            iConnDBNum = FillDataSet(dSet, iRowCnt2, sWinDrive, sESRptPath, sESPath, sProgDBPath, sUserName, True, 0, sError)
+            iReturnCode = FillDataSet(dSet, iRowCnt2, sWinDrive, sESRptPath, sESPath, sProgPath, sUserName, True, 0, sError)
 
             ' Any nonzero return from FillDataSet is treated as failure.
-            If iConnDBNum <> 0 Then
+            If iReturnCode <> 0 Then
                 bwUpdate.ReportProgress(-1, sError)
                 Exit Sub
             End If

@@ -406,7 +406,7 @@ Class Cls_SQLControl
     Public Sub SetFileDateTime(ByVal sFile As String, ByVal sAttachmentDateTime As String)
         Dim drFile As DataRow
         For Each drFile In g_dsRegFiles.Tables("Files").Rows
-            If drFile.Item("File").ToString.Trim.ToUpper = sFile.ToString.ToUpper Then
+            If drFile.Item("File").ToString.Trim.ToUpper = sFile.ToUpper Then
                 drFile.Item("attachmentdatetime") = sAttachmentDateTime
                 g_dsRegFiles.WriteXml(g_sFileDataXML)
                 Exit Sub

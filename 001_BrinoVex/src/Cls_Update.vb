@@ -87,7 +87,7 @@ Friend Class Cls_Update
             ' variable to use for this. On a ES server it has to go in the default
             ' S directory if on a client it can be anywhere so we have to use the
             ' information gleened from the registry.
-            vDir = Environment.SystemDirectory.ToString
+            vDir = Environment.SystemDirectory
             lInt_B = InStr(1, UCase(vDir), "\S")
             ' Take that \ off so when we add it later we do not wind up with \\
             vDir = Mid(vDir, 1, lInt_B - 1)

@@ -30,7 +30,7 @@ Public Class clsSilentRenew
 #Region "Public Function."
 
     Public Sub Run()
-        Dim sliteUpdaterVersion As String = String.Empty
+        Dim sLocalUpdaterVersion As String = String.Empty
         Dim sDBUpdaterVersion As String = String.Empty
         Dim byteAttachment() As Byte = Nothing
         Dim oUpdate As Cls_Update = Nothing
@@ -43,8 +43,8 @@ Public Class clsSilentRenew
             KillUpdater()
 
             '3. Get the version of currently installed RenmeVo.
-            sliteUpdaterVersion = GetGenericFileVersion(GetFenbenexPath() & "\RenmeVo.exe")
-            Logger.WriteEntry("WCR @Run:: DEBUG - Current RenmeVo version: " & sliteUpdaterVersion)
+            sLocalUpdaterVersion = GetGenericFileVersion(GetFenbenexPath() & "\RenmeVo.exe")
+            Logger.WriteEntry("WCR @Run:: DEBUG - Current RenmeVo version: " & sLocalUpdaterVersion)
 
             '4. Get the version of RenmeVo stored in the FenbeNexFileUpdater table.
             sDBUpdaterVersion = getClientUpdaterDatabaseVersion(byteAttachment)
@@ -53,7 +53,7 @@ Public Class clsSilentRenew
             '5. Compare versions: Package from SQL Server, if newer.
             '5.1. Package FenbenexCleintUpdater binary from the database.
             '    An empty installed version means no RenmeVo.exe yet, so it is written.
-            If sDBUpdaterVersion <> "" AndAlso (sliteUpdaterVersion = "" OrElse Date.Parse(sDBUpdaterVersion, Globalization.CultureInfo.InvariantCulture) > Date.Parse(sliteUpdaterVersion, Globalization.CultureInfo.InvariantCulture)) Then
+            If sDBUpdaterVersion <> "" AndAlso (sLocalUpdaterVersion = "" OrElse Date.Parse(sDBUpdaterVersion, Globalization.CultureInfo.InvariantCulture) > Date.Parse(sLocalUpdaterVersion, Globalization.CultureInfo.InvariantCulture)) Then
                 oUpdate = New Cls_Update
                 bWriteFlag = (oUpdate.CreateFile(GetFenbenexPath() & "\RenmeVo.exe", byteAttachment) <> 0)
             End If
@@ -159,7 +159,7 @@ Public Class clsSilentRenew
     Private Function LaunchUpdater(ByVal sServer As String, ByVal sMode As String) As Integer
         Dim sArguments As String = String.Empty
         Dim sPath As String = String.Empty
-        Dim oNFUP As Process = Nothing
+        Dim oUpdater As Process = Nothing
         Dim colProcs As Process() = Nothing
         Dim proc As Process = Nothing
 
@@ -172,10 +172,10 @@ Public Class clsSilentRenew
                 For Each proc In colProcs
                     proc.Kill()
                 Next
-                oNFUP = New Process
-                oNFUP.StartInfo.FileName = sPath
-                oNFUP.StartInfo.Arguments = sArguments
-                oNFUP.Start()
+                oUpdater = New Process
+                oUpdater.StartInfo.FileName = sPath
+                oUpdater.StartInfo.Arguments = sArguments
+                oUpdater.Start()
             Else
                 Logger.WriteEntry("WCR @LaunchUpdater():: Error - Could not locate the Fenbenex Client Updater binary. Please make sure this service is installed inside the [Program Files|Program Files (x86)]\[Fenbenex] directory.")
             End If

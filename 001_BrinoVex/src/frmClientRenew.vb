@@ -4,7 +4,7 @@ Public Class frmClientRenew
     Const CMASTERDB As String = "Master"
     Dim bUpdate As Boolean = False
     Dim StargetDir As String
-    Dim sEpStr_Server As String = ""
+    Dim sESServer As String = ""
     Dim sESDrive As String
     Dim sESPath As String = ""
     Dim sProgServer As String = ""

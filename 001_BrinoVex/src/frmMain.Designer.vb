@@ -90,8 +90,6 @@ Partial Class frmMain
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents PictureEdit1 As DevExpress.XtraEditors.PictureEdit
     Friend WithEvents PictureEdit2 As DevExpress.XtraEditors.PictureEdit
     Friend WithEvents bwUpdate As System.ComponentModel.BackgroundWorker
     Friend WithEvents PanelControl2 As DevExpress.XtraEditors.PanelControl

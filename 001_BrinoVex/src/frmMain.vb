@@ -8,7 +8,7 @@ Public Class frmMain
     Private Const CMASTERDB As String = "Master"
     Private bUpdate As Boolean = False
     Private StargetDir As String
-    Private sEpStr_Server As String = ""
+    Private sESServer As String = ""
     Private sESDrive As String
     Private sESPath As String = ""
     Private sProgServer As String = ""
@@ -63,7 +63,6 @@ Public Class frmMain
 
 
             Dim sAppData As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-            Dim di As New DirectoryInfo(sAppData)
             g_sAppDataDir = sAppData + "\Fenbenex\Updater"
             g_sFileDataXML = g_sAppDataDir + "\Files.xml"
 

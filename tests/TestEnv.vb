@@ -104,8 +104,7 @@ Public Module TestEnv
     End Function
 
     Public Function BuiltExe(sProgram As String) As String
-        Dim sPart As String = If(sProgram = "RenmeVo", "002_RenmeVo", "001_BrinoVex")
-        Return Path.Combine(RepoRoot, sPart, "src", "bin", "Debug", "net48", sProgram & ".exe")
+        Return Path.Combine(RepoRoot, sProgram, "src", "bin", "Debug", "net48", sProgram & ".exe")
     End Function
 
     ''' <summary>The names of the windows on the display (xdotool), to see what a started program shows.</summary>

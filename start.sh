@@ -12,7 +12,7 @@ run=$top/run
 dir="$run/C/Program Files (x86)/FenbeNex/Client Updater"
 mkdir -p "$dir" "$run/bin"
 cp -u "$top"/RenmeVo/src/bin/Debug/net48/*.dll "$top"/RenmeVo/src/bin/Debug/net48/RenmeVo.exe "$top"/BrinoVex/src/bin/Debug/net48/BrinoVex.exe "$dir/"
-cp -u "$top"/0*/src/bin/Debug/net48/*.exe.config "$dir/"
+cp -u "$top"/RenmeVo/src/bin/Debug/net48/RenmeVo.exe.config "$top"/BrinoVex/src/bin/Debug/net48/BrinoVex.exe.config "$dir/"
 cp -u "$top"/stubs/Fenbenex.AllSystem/bin/Debug/net48/Fenbenex.AllSystem.v4.1.dll "$run/bin/"
 if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
   mono "$top/stubs/SqlServer/bin/Debug/net48/SqlServer.exe" -data "$run/data" >"$run/SqlServer.log" 2>&1 &

@@ -53,12 +53,12 @@ static void *next(const char *name)
 #define REAL(ret, name, types) \
     static ret (*real) types; \
     if (!real) real = (ret (*) types)next(#name)
-#define B1 char b1[PATH_MAX]
-#define B2 char b1[PATH_MAX], b2[PATH_MAX]
+#define BUF1 char b1[PATH_MAX]
+#define BUF2 char b1[PATH_MAX], b2[PATH_MAX]
 
 /* One path argument, passed through. */
 #define WRAP1(ret, name, params, types, args) \
-    ret name params { B1; REAL(ret, name, types); return real args; }
+    ret name params { BUF1; REAL(ret, name, types); return real args; }
 
 WRAP1(int, stat, (const char *p, struct stat *s), (const char *, struct stat *), (fix(p, b1), s))
 WRAP1(int, lstat, (const char *p, struct stat *s), (const char *, struct stat *), (fix(p, b1), s))
@@ -101,7 +101,7 @@ WRAP1(int, __openat_2, (int d, const char *p, int f), (int, const char *, int), 
 
 /* Two path arguments. */
 #define WRAP2(name, p, q) \
-    int name(const char *p, const char *q) { B2; REAL(int, name, (const char *, const char *)); return real(fix(p, b1), fix(q, b2)); }
+    int name(const char *p, const char *q) { BUF2; REAL(int, name, (const char *, const char *)); return real(fix(p, b1), fix(q, b2)); }
 WRAP2(rename, from, to)
 WRAP2(link, from, to)
 WRAP2(symlink, target, name)
@@ -119,19 +119,19 @@ static void parents(char *q)
 }
 #define OPEN(name) \
     int name(const char *p, int f, ...) { \
-        B1; MODE(f); const char *q = fix(p, b1); int r; \
+        BUF1; MODE(f); const char *q = fix(p, b1); int r; \
         REAL(int, name, (const char *, int, mode_t)); \
         r = real(q, f, m); \
         if (r < 0 && q != p && (f & O_CREAT) && errno == ENOENT) { parents(b1); r = real(q, f, m); } \
         return r; }
 OPEN(open)
 OPEN(open64)
-int openat(int d, const char *p, int f, ...) { B1; MODE(f); REAL(int, openat, (int, const char *, int, mode_t)); return real(d, fix(p, b1), f, m); }
-int openat64(int d, const char *p, int f, ...) { B1; MODE(f); REAL(int, openat64, (int, const char *, int, mode_t)); return real(d, fix(p, b1), f, m); }
+int openat(int d, const char *p, int f, ...) { BUF1; MODE(f); REAL(int, openat, (int, const char *, int, mode_t)); return real(d, fix(p, b1), f, m); }
+int openat64(int d, const char *p, int f, ...) { BUF1; MODE(f); REAL(int, openat64, (int, const char *, int, mode_t)); return real(d, fix(p, b1), f, m); }
 
 int mkdir(const char *p, mode_t m)
 {
-    B1;
+    BUF1;
     const char *q = fix(p, b1);
     REAL(int, mkdir, (const char *, mode_t));
     int r = real(q, m);
@@ -162,7 +162,7 @@ static char *const *fixargv(char *const *argv, char **copy, size_t max)
 }
 #define EXEC(name, envdecl, envarg) \
     int name(const char *p, char *const argv[] envdecl) { \
-        B1; char *copy[4096]; \
+        BUF1; char *copy[4096]; \
         REAL(int, name, (const char *, char *const * envdecl)); \
         return real(fix(p, b1), fixargv(argv, copy, 4096) envarg); }
 #define COMMA ,

@@ -144,11 +144,9 @@ Public Class frmClientRenew
 
         Dim sSql As String
 
-        Dim dteSystemDate As Date
         Try
             pCls_Update = New Cls_Update
             pCls_Sql = New Cls_SQLControl
-            dteSystemDate = pCls_Update.GetSystemDate
             pStr_WinDrive = pCls_Update.GetWinDrive
             Reg = pCls_Update.CreateFenbenexReg
             If pCls_Sql.SetSqlConn(g_sConnectionString) = True Then

@@ -57,7 +57,6 @@ Public Class frmMain
 
             pCls_Update = New Cls_Update
             pCls_Sql = New Cls_SQLControl
-            Dim dtSys As Date = pCls_Update.GetSystemDate
             g_sWinDrive = pCls_Update.GetWinDrive
             InitializeFileSettings()
 
